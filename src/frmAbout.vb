@@ -27,9 +27,9 @@ Public Class frmAbout
         AddHandler myButton.Click, AddressOf myButton_Click
 
         If True Then
-            Me.Label2.Text = "Version: " & nxMax_majorVersion.ToString("F0") & "." & padZeros(nxMax_subVersion, 2)
+            Me.Label2.Text = "Version: " & versionMajor.ToString("F0") & "." & padZeros(versionMinor, 2)
         Else
-            Me.Label2.Text = "Version: " & nxMax_majorVersion.ToString("F0") & "." & padZeros(nxMax_subVersion, 2) & "." & padZeros(nxMax_sub1Version, 2)
+            Me.Label2.Text = "Version: " & versionMajor.ToString("F0") & "." & padZeros(versionMinor, 2) & "." & padZeros(versionBuild, 2)
         End If
 
         Me.Label3.Text = "Designed and developed for Contoso Motorsport by: Fabrikam Systems Inc."

@@ -644,6 +644,7 @@ Public Class frmDataAcqSetup
                 frmGlobal.dataAcqData.y(11).enable = False
             End If
         End If
+        frmGlobal.dataAcqData.y(12).enable = (myHeaterEnable > 0)
         ' A super user sees every channel regardless of the header flags. The units and limits set
         ' above still apply.
         If superUserFlag = True Then

@@ -1280,7 +1280,7 @@ Module frmGlobal
   Public Function padZeros(ByVal num As Byte, ByVal length As Integer) As String
     Dim tmpStr As String
     Dim i As Integer
-    tmpStr = Format(num, "F0")
+    tmpStr = Strings.Format(num, "F0")
     For i = Len(tmpStr) + 1 To length
       tmpStr = "0" & tmpStr
     Next i

@@ -118,7 +118,7 @@ Public Class frmHeaterControl
             myEnable.Checked = False
         End If
         myText.Text = engineData.heaterPressureSetpoint.ToString("F0")
-        If engineData.heaterEnableChannel < UBound(frmGlobal.inputChannelArray) Then
+        If engineData.heaterEnableChannel <= UBound(frmGlobal.inputChannelArray) Then
             myCombo.SelectedIndex = engineData.heaterEnableChannel
         Else
             myCombo.SelectedIndex = 0

@@ -268,7 +268,7 @@ Public Class frmMain
             .ShortcutKeys = Keys.A Or Keys.Control
         End With
         '>>>Controller Section
-        menuController.DropDownItems.AddRange(New ToolStripItem() {menuFindEcu, menuDiagnostics})
+        menuController.DropDownItems.AddRange(New ToolStripItem() {menuFindEcu, menuDiagnostics, menuAdvDiagnostics})
 
         '-----------------------
         'tuning menu
@@ -1898,7 +1898,7 @@ Public Class frmMain
             ' written after it. ReadChars decodes UTF-8, so this lines up only while the version
             ' text is single-byte.
             versionString = New String(myBinaryReader.ReadChars(51))
-            versionString = Microsoft.VisualBasic.Left(versionString, 23)
+            versionString = Microsoft.VisualBasic.Left(versionString, 16)
 
             'check the file header
             If StrComp("ZalvaDex File (V", versionString) = 0 Then

@@ -49,7 +49,7 @@ Public Class frmPlot
 
         ' Add any initialization after the InitializeComponent() call.
         Me.Text = "Plot"
-        windowNumber = CInt(DisplayWindowID.plot)
+        windowNumber = frmPlotWindowNumber
         Me.DoubleBuffered = True
         Me.BackColor = Color.Black
         Me.ForeColor = Color.White
@@ -63,11 +63,11 @@ Public Class frmPlot
     End Sub
 
     Private Sub frmActivated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        windowWithFocus = CInt(DisplayWindowID.plot)
+        windowWithFocus = frmPlotWindowNumber
     End Sub
 
     Private Sub frmDeactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
-        windowWithFocus = CInt(DisplayWindowID.none)
+        windowWithFocus = 0
     End Sub
 
     Private Sub frmFormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing

@@ -78,7 +78,7 @@ Public Class frmWaterMethControl
 
         InitializeComponent()
         errorLabel.Text = ""
-        windowNumber = frmMain.e_windowNum.waterMeth
+        windowNumber = frmWaterMethControlWindowNumber
         '
         Me.Text = "Water Meth Control"
         MaximizeBox = False
@@ -108,11 +108,11 @@ Public Class frmWaterMethControl
     End Sub
 
     Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        frmGlobal.windowWithFocus = frmMain.e_windowNum.waterMeth
+        frmGlobal.windowWithFocus = frmWaterMethControlWindowNumber
     End Sub
 
     Private Sub frmStage_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
-        frmGlobal.windowWithFocus = frmMain.e_windowNum.none
+        frmGlobal.windowWithFocus = 0
     End Sub
 
     Private Sub frmStage_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing

@@ -1,0 +1,88 @@
+''' <summary>
+''' frmCom talking through the FTD2XX_NET stand-in to the stand-in controller, whose memory is a
+''' fresh folder for each test.
+''' </summary>
+Public Class FtdiControllerTests
+    Implements IDisposable
+
+    Private memory As String
+    Private messages As New List(Of String)
+    Private WithEvents closer As New Timer With {.Interval = 50}
+
+    ''' <summary>Answers every message box the program raises, noting its text.</summary>
+    Private Sub closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles closer.Tick
+        For Each box As frmMsg In Application.OpenForms.OfType(Of frmMsg)().ToList()
+            messages.Add(box.myMessageString)
+            box.Close()
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The program's My.Forms.frmMain, which frmCom reports to. This project has a My.MyProject of
+    ''' its own, so the program's is reached by reflection.
+    ''' </summary>
+    Private Function mainWindow() As frmMain
+        Dim myProject As Type = GetType(frmMain).Assembly.GetType("solviDex.My.MyProject")
+        Dim forms As Object = myProject.GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        Return CType(forms.GetType().GetProperty("frmMain").GetValue(forms), frmMain)
+    End Function
+
+    Private Sub findController()
+        memory = Path.Combine(Path.GetTempPath(), "solviDex-tests-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(memory)
+        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", memory)
+        Dim main As frmMain = mainWindow()
+        frmCom.findTheEcu(False)
+        main.myTimer.Enabled = False
+        closer.Enabled = True
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        closer.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub HelloFindsTheControllerOnline()
+        findController()
+        Assert.True(frmGlobal.ecuFoundFlag)
+        Assert.True(frmGlobal.ecuOnline)
+        Assert.False(frmGlobal.ecuInBootModeFlag)
+    End Sub
+
+    <Fact>
+    Public Sub StageWrittenToATuneReadsBack()
+        findController()
+        frmGlobal.engineData.stage(2, 1).percentStart = -300
+        frmGlobal.engineData.stage(2, 1).rampArray(3) = 1234
+        frmCom.manageTune(1, 1)
+        Assert.True(frmCom.writeStage(2, 1))
+        Assert.True(File.Exists(Path.Combine(memory, "stage2-tune1.bin")))
+
+        frmGlobal.engineData.stage(2, 1).percentStart = 0
+        frmGlobal.engineData.stage(2, 1).rampArray(3) = 0
+        Assert.Equal(comStatus.ok, frmCom.readStage(2, 1))
+        Assert.Equal(-300S, frmGlobal.engineData.stage(2, 1).percentStart)
+        Assert.Equal(1234S, frmGlobal.engineData.stage(2, 1).rampArray(3))
+    End Sub
+
+    <Fact>
+    Public Sub NoAnswerTimesOutAndGoesOffline()
+        findController()
+        frmCom.ftDevice.Close()
+        Assert.Equal(comStatus.timeout, frmCom.readConfig())
+        Assert.False(frmGlobal.ecuOnline)
+        Assert.Contains("Communication Lost!", messages)
+    End Sub
+
+    <Fact>
+    Public Sub WrongSyncIsReported()
+        findController()
+        Dim frame(89) As Byte
+        frame(0) = &H50
+        File.WriteAllBytes(Path.Combine(memory, "config.bin"), frame)
+        Assert.Equal(comStatus.wrongSync, frmCom.readConfig())
+        Assert.True(frmGlobal.ecuOnline)
+        Assert.Contains("Invalid Sync:", messages)
+    End Sub
+
+End Class
