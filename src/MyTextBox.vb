@@ -2,7 +2,7 @@
 ''' A text box for one number. The forms set myValue, myFormat and the limits, and show
 ''' Format(myValue, myFormat). When the box loses focus the typed text is taken as a number, held
 ''' within myMinValue to myMaxValue, stored in myValue and shown in myFormat, all before the form's
-''' LostFocus handler reads myValue. Text that is not a number leaves myValue as it was.
+''' LostFocus handler reads myValue. Text that is not a number leaves myValue as it was when the box got the focus.
 ''' </summary>
 Public Class MyTextBox
     Inherits TextBox
@@ -11,6 +11,12 @@ Public Class MyTextBox
     Public Property myFormat As String
     Public Property myMinValue As Single
     Public Property myMaxValue As Single
+
+    Protected Overrides Sub OnEnter(ByVal e As System.EventArgs)
+        ' Forms that set only Text get the value shown as the value to keep.
+        If IsNumeric(Me.Text) Then myValue = CSng(Me.Text)
+        MyBase.OnEnter(e)
+    End Sub
 
     Protected Overrides Sub OnLostFocus(ByVal e As System.EventArgs)
         Dim f As Single

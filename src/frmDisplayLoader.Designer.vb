@@ -95,7 +95,7 @@ Partial Class frmDisplayLoader
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "frmDisplayLoader"
-        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.Text = "Max 5: Display Loader"
         CType(Me.tmrReadTimeout, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)

@@ -12,6 +12,13 @@ Public Class frmDisplayLoader
         AddHandler tmrReadTimeout.Elapsed, AddressOf usb.OnReadTimeout
     End Sub
 
+    Private Sub frmDisplayLoader_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' As frmLoad: centred horizontally on frmMain, its top 50 pixels below frmMain's title bar.
+        If Owner IsNot Nothing Then
+            Me.Location = New Point(Owner.Left + (Owner.Width - Width) / 2, Owner.Top + (Owner.Height - Owner.ClientRectangle.Height) + 50)
+        End If
+    End Sub
+
     Private Sub browseButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles browseButton.Click
         Dim myOpenFileDialog As New OpenFileDialog
         myOpenFileDialog.FileName = fileNameText.Text

@@ -38,11 +38,12 @@ Partial Class frmMsg
         Me.errorPictureBox.Size = New System.Drawing.Size(32, 32)
         Me.errorPictureBox.TabIndex = 0
         Me.errorPictureBox.TabStop = False
+        Me.errorPictureBox.Visible = False
         '
         'messageLabel
         '
         Me.messageLabel.AutoSize = True
-        Me.messageLabel.Location = New System.Drawing.Point(56, 20)
+        Me.messageLabel.Location = New System.Drawing.Point(20, 20)
         Me.messageLabel.MaximumSize = New System.Drawing.Size(400, 0)
         Me.messageLabel.Name = "messageLabel"
         Me.messageLabel.Size = New System.Drawing.Size(39, 13)

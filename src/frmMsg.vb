@@ -22,12 +22,13 @@ Public Class frmMsg
             Case myMsgBoxType.Critical
                 Me.Text = "Error"
                 errorPictureBox.Image = SystemIcons.Error.ToBitmap
+                errorPictureBox.Visible = True
+                messageLabel.Left = errorPictureBox.Right + 12
                 Me.AcceptButton = okButton
             Case Else
                 Me.Text = "Message"
                 Me.AcceptButton = okButton
         End Select
-        errorPictureBox.Visible = (myMessageType = myMsgBoxType.Critical)
 
         ' The box grows with the text; the buttons are centred under it.
         Dim buttonTop As Integer = Math.Max(messageLabel.Bottom, errorPictureBox.Bottom) + 20

@@ -12,6 +12,7 @@ Public Class frmProgress
         myProgressBar.Maximum = pageCount
         myCancelButton.Enabled = True
         Call showValue()
+        Me.ClientSize = New Size(myProgressBar.Right + 12, myCancelButton.Bottom + 12)
         ' Both are children of frmMain, so the box is centred over the data acquisition window.
         Me.Location = New Point(frmDataAcqSetup.Left + (frmDataAcqSetup.Width - Me.Width) / 2, _
                                 frmDataAcqSetup.Top + (frmDataAcqSetup.Height - Me.Height) / 2)

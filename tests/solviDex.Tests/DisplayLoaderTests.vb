@@ -1,25 +1,15 @@
 Public Class DisplayLoaderTests
 
-    ''' <summary>
-    ''' The program's default instance, the one usb.vb uses (this project's own My hides the program's
-    ''' My.Forms).
-    ''' </summary>
-    Private Shared Function loaderForm() As frmDisplayLoader
-        Dim myProject As Type = GetType(frmDisplayLoader).Assembly.GetType("solviDex.My.MyProject")
-        Dim forms As Object = myProject.GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
-        Return forms.GetType().GetProperty("frmDisplayLoader").GetValue(forms)
-    End Function
-
     ''' <summary>Help > Update Display Firmware with a file chosen, the stand-in display plugged in.</summary>
     <Fact>
     Public Sub UpdateSendsTheWholeFileToTheDisplay()
         Dim dir As String = Path.Combine(Path.GetTempPath(), "solviDex-display-" & Guid.NewGuid().ToString("N"))
-        Dim firmware As String = Path.Combine(dir & "-firmware.hex")
+        Dim firmware As String = dir & ".bin"
         Dim data(3000) As Byte
         Call New Random(6).NextBytes(data)
         File.WriteAllBytes(firmware, data)
         Environment.SetEnvironmentVariable("SOLVIDEX_DISPLAY_DIR", dir)
-        Dim loader = loaderForm()
+        Dim loader = solviDex.My.MyProject.Forms.frmDisplayLoader
         Try
             loader.Show()
             loader.fileNameText.Text = firmware
@@ -36,7 +26,8 @@ Public Class DisplayLoaderTests
     Public Sub UpdateWithoutDisplaySaysNoneFound()
         Dim firmware As String = Path.GetTempFileName()
         File.WriteAllBytes(firmware, {1, 2, 3})
-        Dim loader = loaderForm()
+        Environment.SetEnvironmentVariable("SOLVIDEX_DISPLAY_DIR", Nothing)
+        Dim loader = solviDex.My.MyProject.Forms.frmDisplayLoader
         Try
             loader.Show()
             loader.fileNameText.Text = firmware

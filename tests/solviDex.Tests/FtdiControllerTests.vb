@@ -39,6 +39,7 @@ Public Class FtdiControllerTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         closer.Dispose()
+        If memory IsNot Nothing Then Directory.Delete(memory, True)
     End Sub
 
     <Fact>
