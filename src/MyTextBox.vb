@@ -12,10 +12,10 @@ Public Class MyTextBox
     Public Property myMinValue As Single
     Public Property myMaxValue As Single
 
-    Protected Overrides Sub OnEnter(ByVal e As System.EventArgs)
+    Protected Overrides Sub OnGotFocus(ByVal e As System.EventArgs)
         ' Forms that set only Text get the value shown as the value to keep.
         If IsNumeric(Me.Text) Then myValue = CSng(Me.Text)
-        MyBase.OnEnter(e)
+        MyBase.OnGotFocus(e)
     End Sub
 
     Protected Overrides Sub OnLostFocus(ByVal e As System.EventArgs)

@@ -932,7 +932,7 @@ Public Class frmMain
 
         End If
 
-        ToolStripButton1.Visible = frmGlobal.ecuOnline
+        ToolStripButton1.Visible = frmGlobal.ecuOnline And Not frmGlobal.ecuInBootModeFlag
 
         Dim DataAcqString As String = ""
         ' These are the controller's data-acquisition state codes 0 to 10; any other value shows

@@ -17,21 +17,11 @@ Public Class FtdiControllerTests
         Next
     End Sub
 
-    ''' <summary>
-    ''' The program's My.Forms.frmMain, which frmCom reports to. This project has a My.MyProject of
-    ''' its own, so the program's is reached by reflection.
-    ''' </summary>
-    Private Function mainWindow() As frmMain
-        Dim myProject As Type = GetType(frmMain).Assembly.GetType("solviDex.My.MyProject")
-        Dim forms As Object = myProject.GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
-        Return CType(forms.GetType().GetProperty("frmMain").GetValue(forms), frmMain)
-    End Function
-
     Private Sub findController()
         memory = Path.Combine(Path.GetTempPath(), "solviDex-tests-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(memory)
         Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", memory)
-        Dim main As frmMain = mainWindow()
+                Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain
         frmCom.findTheEcu(False)
         main.myTimer.Enabled = False
         closer.Enabled = True

@@ -23,14 +23,15 @@ Public Class MyTextBoxTests
         Dim box = heater.Controls.OfType(Of MyTextBox)().Single()
         Dim combo = heater.Controls.OfType(Of MyComboBox)().Single()
 
+        ' The form sets only the box's Text; text that is not a number keeps the value shown.
+        typeAndLeave(box, combo, "abc")
+        Assert.Equal(100S, frmGlobal.engineData.heaterPressureSetpoint)
+        Assert.Equal("100", box.Text)
+
         typeAndLeave(box, combo, "750")
         Assert.Equal(750S, frmGlobal.engineData.heaterPressureSetpoint)
 
         typeAndLeave(box, combo, "99999")
-        Assert.Equal(1500S, frmGlobal.engineData.heaterPressureSetpoint)
-        Assert.Equal("1500", box.Text)
-
-        typeAndLeave(box, combo, "abc")
         Assert.Equal(1500S, frmGlobal.engineData.heaterPressureSetpoint)
         Assert.Equal("1500", box.Text)
         heater.Dispose()
