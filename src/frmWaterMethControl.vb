@@ -203,6 +203,7 @@ Public Class frmWaterMethControl
 
     Public Sub loadData()
 
+        setupFlag = True
         ' myData and myXdata hold 51 entries, so percentArray may have at most 51, while the graph
         ' uses only the first 11.
         nMax = UBound(frmGlobal.engineData.waterMethControl.percentArray)
@@ -238,7 +239,7 @@ Public Class frmWaterMethControl
             rampText(i).Text = Format(rampText(i).myValue, rampText(i).myFormat)
         Next
         '
-
+        setupFlag = False
         Call initGraphData()
         setupEnables()
         Me.Refresh()

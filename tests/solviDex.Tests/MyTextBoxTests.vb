@@ -34,7 +34,7 @@ Public Class MyTextBoxTests
         typeAndLeave(box, combo, "99999")
         Assert.Equal(1500S, frmGlobal.engineData.heaterPressureSetpoint)
         Assert.Equal("1500", box.Text)
-        heater.Dispose()
+        heater.Close()
     End Sub
 
 End Class

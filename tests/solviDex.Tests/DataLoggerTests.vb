@@ -1,0 +1,135 @@
+''' <summary>
+''' The data logger: a run logged in the stand-in controller's flash is listed, downloaded page by
+''' page and loaded for the plot by frmDataAcqSetup (Data Acquisition > Setup/View Data, then
+''' View Run on MAX5).
+''' </summary>
+Public Class DataLoggerTests
+    Implements IDisposable
+
+    Private memory As String = Path.Combine(Path.GetTempPath(), "solviDex-tests-" & Guid.NewGuid().ToString("N"))
+    Private savedDataDirectory As String
+    Private messages As New List(Of String)
+    Private WithEvents closer As New Timer With {.Interval = 50}
+
+    Private Sub closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles closer.Tick
+        For Each box As frmMsg In Application.OpenForms.OfType(Of frmMsg)().ToList()
+            messages.Add(box.myMessageString)
+            box.Close()
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        closer.Dispose()
+        solviDex.My.MyProject.Forms.frmMain.closeAllWindows()
+        solviDex.My.MyProject.Forms.frmMain.myTimer.Enabled = False
+        solviDex.My.MyProject.Forms.frmMain.Hide()
+        If savedDataDirectory IsNot Nothing Then frmGlobal.dataDirectory = savedDataDirectory
+        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", Nothing)
+        Directory.Delete(memory, True)
+    End Sub
+
+    ''' <summary>A 260-byte frame in the controller's memory: sync, the 256 data bytes, sync.</summary>
+    Private Sub writeFrame(ByVal name As String, ByVal data() As Byte)
+        Dim frame(259) As Byte
+        frame(0) = &H50
+        frame(1) = &H45
+        Array.Copy(data, 0, frame, 2, data.Length)
+        frame(258) = &H45
+        frame(259) = &H50
+        File.WriteAllBytes(Path.Combine(memory, name), frame)
+    End Sub
+
+    ''' <summary>
+    ''' Logs a run in pages firstPage to firstPage + 10, six 42-byte samples a page, 0.1 s apart
+    ''' (37500 timer counts), rpm 3000 + 10 per sample and battery 12.50 V. Bytes 2 and 3 of the
+    ''' samples carry the run's header block: 170, 85, file index, ..., heater flag at 43.
+    ''' </summary>
+    Private Sub logRun(ByVal firstPage As Integer, ByVal heaterFlag As Byte)
+        Dim header(131) As Byte
+        header(0) = 170
+        header(1) = 85
+        header(2) = 1
+        header(5) = 1 'rpm enabled
+        header(43) = heaterFlag
+        ' The three user inputs' calibration from offset 50, 25 bytes each: enable, name, then
+        ' 0.5 V and 4.5 V read as -100 and 100 (the program's defaults).
+        For user As Integer = 0 To 2
+            Dim cal() As Byte = {0.5F, 4.5F, -100.0F, 100.0F}.SelectMany(Function(f) BitConverter.GetBytes(f)).ToArray()
+            Array.Copy(cal, 0, header, 50 + 25 * user + 9, cal.Length)
+        Next
+        For page As Integer = 0 To 10
+            Dim data(255) As Byte
+            For k As Integer = 0 To 5
+                Dim s As Integer = page * 6 + k
+                Dim i As Integer = k * 42
+                Dim count As Integer = (s * 37500) Mod 65536
+                data(i) = CByte(count \ 256)
+                data(i + 1) = CByte(count Mod 256)
+                data(i + 2) = header(2 * s)
+                data(i + 3) = header(2 * s + 1)
+                data(i + 4) = CByte((3000 + 10 * s) \ 256)
+                data(i + 5) = CByte((3000 + 10 * s) Mod 256)
+                data(i + 16) = CByte(1250 \ 256)
+                data(i + 17) = CByte(1250 Mod 256)
+            Next
+            writeFrame("page" & (firstPage + page) & ".bin", data)
+        Next
+        ' File list: slot 0 holds the run, start page then end page (one past the last), high first.
+        writeFrame("filelist.bin", {0, CByte(firstPage), 0, CByte(firstPage + 11)})
+        ' Real-time frame: the controller's current file index (byte 48) is this run, slot 0 + 1.
+        Dim realTime(63) As Byte
+        realTime(0) = &H50
+        realTime(1) = &H45
+        realTime(48) = 1
+        realTime(62) = &H45
+        realTime(63) = &H50
+        File.WriteAllBytes(Path.Combine(memory, "realtime.bin"), realTime)
+    End Sub
+
+    Private Function allControls(ByVal parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(allControls(c)))
+    End Function
+
+    <Fact>
+    Public Sub LoggedRunIsDownloadedAndLoadedForThePlot()
+        Directory.CreateDirectory(memory)
+        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", memory)
+        logRun(16, 1)
+        closer.Enabled = True
+        ' The data window is a child of the main window, shown as at the program's start (its
+        ' search question is answered No here).
+        Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain
+        main.Show()
+        ' The data folder, set after the start has read it from the settings. fixDirectory
+        ' appends a backslash, which Mono takes as part of a name: the files land in memory.
+        savedDataDirectory = frmGlobal.dataDirectory
+        frmGlobal.dataDirectory = memory & "/"
+        Directory.CreateDirectory(memory & "/\")
+        frmCom.findTheEcu(False)
+        main.myTimer.Enabled = False
+        messages.Clear()
+        frmGlobal.dataAcqData.y(frmGlobal.LINE_INDEX_HEATER).enable = False
+
+        Dim menus As MenuStrip = main.Controls.OfType(Of MenuStrip)().Single()
+        CType(menus.Items(4), ToolStripMenuItem).DropDownItems(0).PerformClick()
+        Dim setup As frmDataAcqSetup = solviDex.My.MyProject.Forms.frmDataAcqSetup
+        Dim runs As ListView = allControls(setup).OfType(Of ListView)().Single(Function(l) l.Columns.Count = 4)
+        Assert.Equal({"Run 1", "16", "27"}, {runs.Items(0).Text, runs.Items(0).SubItems(2).Text, runs.Items(0).SubItems(3).Text})
+        runs.Items(0).Selected = True
+        allControls(setup).OfType(Of Button)().Single(Function(b) b.Text = "View Run on MAX5").PerformClick()
+
+        Assert.Empty(messages)
+        Assert.Single(Directory.GetFiles(memory, "*Run 1 *.nxData"))
+        ' Sample 10, the fifth of page 17: one second into the run.
+        Assert.Equal(1.0F, frmGlobal.dataAcqData.time(10), 3)
+        Assert.Equal(3100.0F, frmGlobal.dataAcqData.y(frmGlobal.LINE_INDEX_RPM).data(10))
+        Assert.Equal(12.5F, frmGlobal.dataAcqData.y(frmGlobal.LINE_INDEX_BATTERY).data(10), 3)
+        Assert.True(frmGlobal.dataAcqData.y(frmGlobal.LINE_INDEX_RPM).enable)
+        ' The header's heater flag turns the heater line on.
+        Assert.True(frmGlobal.dataAcqData.y(frmGlobal.LINE_INDEX_HEATER).enable)
+        Dim plot As frmPlot = solviDex.My.MyProject.Forms.frmPlot
+        Assert.True(plot.Visible)
+        Assert.Equal("Run 1", plot.Text)
+    End Sub
+
+End Class

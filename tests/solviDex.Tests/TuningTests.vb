@@ -1,0 +1,69 @@
+''' <summary>
+''' The tuning windows, each made and opened with setupWindow as the Tuning menu opens it, and used
+''' through its own controls, with the stand-in controller (a fresh memory folder) behind them.
+''' </summary>
+Public Class TuningTests
+    Implements IDisposable
+
+    Private memory As String = Path.Combine(Path.GetTempPath(), "solviDex-tests-" & Guid.NewGuid().ToString("N"))
+    Private messages As New List(Of String)
+    Private WithEvents closer As New Timer With {.Interval = 50, .Enabled = True}
+
+    ''' <summary>Answers every message box the program raises, noting its text.</summary>
+    Private Sub closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles closer.Tick
+        For Each box As frmMsg In Application.OpenForms.OfType(Of frmMsg)().ToList()
+            messages.Add(box.myMessageString)
+            box.Close()
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        closer.Dispose()
+        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", Nothing)
+        If Directory.Exists(memory) Then Directory.Delete(memory, True)
+    End Sub
+
+    <Fact>
+    Public Sub FinalPercentTypedInOutput1ReachesTheController()
+        Directory.CreateDirectory(memory)
+        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", memory)
+        Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain
+        frmCom.findTheEcu(False)
+        main.myTimer.Enabled = False
+        Dim tune As Byte = frmGlobal.engineData.tuneIndex
+        frmGlobal.engineData.stage(0, tune).enable = 1
+        frmGlobal.engineData.stage(4, tune).enable = 0
+        Dim output1 As New frmStage(0)
+        output1.setupWindow()
+        Dim boxes = output1.rampFrame.Controls.OfType(Of MyTextBox)().ToList()
+        Dim finalPercent = boxes.Single(Function(b) CInt(b.Tag) = 1)
+
+        finalPercent.Focus()
+        Application.DoEvents()
+        finalPercent.Text = "80"
+        boxes.Single(Function(b) CInt(b.Tag) = 0).Focus()
+        Application.DoEvents()
+
+        Assert.Equal(800S, frmGlobal.engineData.stage(0, tune).percentEnd)
+        Assert.Equal(800S, frmGlobal.engineData.stage(0, tune).percentArray(10))
+        frmGlobal.engineData.stage(0, tune).percentEnd = 0
+        frmCom.manageTune(1, tune)
+        Assert.Equal(comStatus.ok, frmCom.readStage(0, tune))
+        Assert.Equal(800S, frmGlobal.engineData.stage(0, tune).percentEnd)
+        output1.Close()
+    End Sub
+
+    ''' <summary>"Chan C &lt; 2.5V" is the last entry of inputChannelArray, and a valid channel.</summary>
+    <Fact>
+    Public Sub HeaterShowsTheLastInputChannelWithoutDataError()
+        frmGlobal.engineData.heaterEnable = 1
+        frmGlobal.engineData.heaterEnableChannel = CByte(UBound(frmGlobal.inputChannelArray))
+        Dim heater As New frmHeaterControl()
+        heater.SetupWindow()
+
+        Assert.Equal("Chan C < 2.5V", heater.Controls.OfType(Of MyComboBox)().Single().SelectedItem)
+        Assert.DoesNotContain("Heater Control: Data Error!", messages)
+        heater.Close()
+    End Sub
+
+End Class
