@@ -1342,6 +1342,7 @@ Public Class frmDataAcqSetup
                         myDir(2) = startPage(ii)
                         myDir(3) = endPage(ii)
                         myItems = New ListViewItem(myDir)
+                        myItems.Tag = ii
                         .Items.Add(myItems)
                     End If
                 Next
@@ -1368,9 +1369,9 @@ Public Class frmDataAcqSetup
                         .myMsgBox("Please Select a Run!", myMsgBoxType.Ok)
                     End With
                 Case 1
-                    ' The row index goes straight into startPage, endPage and maxTimeArray, so the
-                    ' list rows must stay in the order createDirectory added them.
-                    Dim myIndex As Integer = .SelectedIndices(0)
+                    ' Each row's Tag is its index into startPage, endPage and maxTimeArray, as
+                    ' createDirectory added it; the empty slot has no row.
+                    Dim myIndex As Integer = CInt(.SelectedItems(0).Tag)
                     startP = CType(startPage(myIndex), UInt16)
                     endP = CType(endPage(myIndex), UInt16)
                     totalTime = " (" & maxTimeArray(myIndex).ToString("F0") & " sec)"
@@ -1511,6 +1512,7 @@ Public Class frmDataAcqSetup
             ' words, so the sample records start at a fixed offset. Both are overwritten in place
             ' once the download ends.
             frmGlobal.dataAcqData.nMax = 0
+            frmGlobal.dataAcqData.header = New Byte(500) {}
             bw.Write(frmGlobal.dataAcqData.nMax)
             'An array called headerFlags was firt built and then put in front of
             '  the n-Max and the time, y() array.  Now we have to write out the elements

@@ -40,17 +40,17 @@ Public Class DataLoggerTests
     End Sub
 
     ''' <summary>
-    ''' Logs a run in pages firstPage to firstPage + 10, six 42-byte samples a page, 0.1 s apart
-    ''' (37500 timer counts), rpm 3000 + 10 per sample and battery 12.50 V. Bytes 2 and 3 of the
-    ''' samples carry the run's header block: 170, 85, file index, ..., heater flag at 43.
+    ''' Logs run 1 in pages 16 to 26, six 42-byte samples a page, 0.1 s apart (37500 timer
+    ''' counts), rpm 3000 + 10 per sample and battery 12.50 V. Bytes 2 and 3 of the samples carry
+    ''' the run's header block: 170, 85, file index, ..., heater flag at 43.
     ''' </summary>
-    Private Sub logRun(ByVal firstPage As Integer, ByVal heaterFlag As Byte)
+    Private Sub logRun()
         Dim header(131) As Byte
         header(0) = 170
         header(1) = 85
         header(2) = 1
         header(5) = 1 'rpm enabled
-        header(43) = heaterFlag
+        header(43) = 1 'heater on
         ' The three user inputs' calibration from offset 50, 25 bytes each: enable, name, then
         ' 0.5 V and 4.5 V read as -100 and 100 (the program's defaults).
         For user As Integer = 0 To 2
@@ -72,10 +72,10 @@ Public Class DataLoggerTests
                 data(i + 16) = CByte(1250 \ 256)
                 data(i + 17) = CByte(1250 Mod 256)
             Next
-            writeFrame("page" & (firstPage + page) & ".bin", data)
+            writeFrame("page" & (16 + page) & ".bin", data)
         Next
         ' File list: slot 0 holds the run, start page then end page (one past the last), high first.
-        writeFrame("filelist.bin", {0, CByte(firstPage), 0, CByte(firstPage + 11)})
+        writeFrame("filelist.bin", {0, 16, 0, 27})
         ' Real-time frame: the controller's current file index (byte 48) is this run, slot 0 + 1.
         Dim realTime(63) As Byte
         realTime(0) = &H50
@@ -94,7 +94,7 @@ Public Class DataLoggerTests
     Public Sub LoggedRunIsDownloadedAndLoadedForThePlot()
         Directory.CreateDirectory(memory)
         Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", memory)
-        logRun(16, 1)
+        logRun()
         closer.Enabled = True
         ' The data window is a child of the main window, shown as at the program's start (its
         ' search question is answered No here).
