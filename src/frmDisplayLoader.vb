@@ -75,8 +75,6 @@ Public Class frmDisplayLoader
             ' outputBufferLength is the last index: the count byte and the data after it.
             outputBufferLength = count
             myflag = usb.ExchangeInputAndOutputReports()
-            ' The read has ended, so its timeout must not fire.
-            tmrReadTimeout.Stop()
             ' inputBuffer(0) holds the report ID, so the echo starts at index 1.
             For i As Integer = 0 To outputBufferLength
                 If inputBuffer(i + 1) <> outputBuffer(i) Then myflag = False

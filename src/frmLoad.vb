@@ -378,7 +378,7 @@ Public Class frmLoad
                     For cnt As Integer = 0 To txlength - 1
                         myBuffer(cnt) = 0  'this is the bad object address
                     Next
-                    sendEcuData(myBuffer, CUInt(newlength))
+                    sendEcuData(myBuffer, txlength)
                     tmpError = -1
                 End If
             End If

@@ -369,7 +369,7 @@ Module usb
                         Next
                         ' inputBufferLength is a last index. A 65-byte report gives 64.
                         inputBufferLength = inputReportBuffer.Length - 1
-                        status = True
+                        status = Not waitForDataFlag
                     Else
                         CloseCommunications()
                     End If
@@ -432,8 +432,8 @@ Module usb
             fileStreamdevicedata.EndRead(ar) 'without a preceding BeginRead, this will throw an exeption
 
             ' Stopping the timer here keeps OnReadTimeout from closing a connection whose read has
-            ' already finished.
-            frmDisplayLoader.tmrReadTimeout.Stop()
+            ' already finished. This runs on the read's own thread, so the form is reached through FrmMy.
+            FrmMy.tmrReadTimeout.Stop()
 
             If ar.IsCompleted Then
                 ' Only a completed read releases the wait loop. If EndRead throws, the flag stays

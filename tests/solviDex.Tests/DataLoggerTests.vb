@@ -40,15 +40,15 @@ Public Class DataLoggerTests
     End Sub
 
     ''' <summary>
-    ''' Logs run 1 in pages 16 to 26, six 42-byte samples a page, 0.1 s apart (37500 timer
-    ''' counts), rpm 3000 + 10 per sample and battery 12.50 V. Bytes 2 and 3 of the samples carry
-    ''' the run's header block: 170, 85, file index, ..., heater flag at 43.
+    ''' Logs run r in pages 16r to 16r + 10, six 42-byte samples a page, 0.1 s apart (37500 timer
+    ''' counts), rpm 1000r + 2000 + 10 per sample and battery 12.50 V. Bytes 2 and 3 of the samples
+    ''' carry the run's header block: 170, 85, file index, ..., heater flag at 43.
     ''' </summary>
-    Private Sub logRun()
+    Private Sub logRun(ByVal r As Integer)
         Dim header(131) As Byte
         header(0) = 170
         header(1) = 85
-        header(2) = 1
+        header(2) = CByte(r)
         header(5) = 1 'rpm enabled
         header(43) = 1 'heater on
         ' The three user inputs' calibration from offset 50, 25 bytes each: enable, name, then
@@ -67,16 +67,17 @@ Public Class DataLoggerTests
                 data(i + 1) = CByte(count Mod 256)
                 data(i + 2) = header(2 * s)
                 data(i + 3) = header(2 * s + 1)
-                data(i + 4) = CByte((3000 + 10 * s) \ 256)
-                data(i + 5) = CByte((3000 + 10 * s) Mod 256)
+                data(i + 4) = CByte((1000 * r + 2000 + 10 * s) \ 256)
+                data(i + 5) = CByte((1000 * r + 2000 + 10 * s) Mod 256)
                 data(i + 16) = CByte(1250 \ 256)
                 data(i + 17) = CByte(1250 Mod 256)
             Next
-            writeFrame("page" & (16 + page) & ".bin", data)
+            writeFrame("page" & (16 * r + page) & ".bin", data)
         Next
-        ' File list: slot 0 holds the run, start page then end page (one past the last), high first.
-        writeFrame("filelist.bin", {0, 16, 0, 27})
-        ' Real-time frame: the controller's current file index (byte 48) is this run, slot 0 + 1.
+        ' File list: slot n - 1 holds run n for runs 1 to r, start page then end page (one past
+        ' the last), high first.
+        writeFrame("filelist.bin", Enumerable.Range(1, r).SelectMany(Function(n) New Byte() {0, CByte(16 * n), 0, CByte(16 * n + 11)}).ToArray())
+        ' Real-time frame: the controller's current file index (byte 48) is run 1, slot 0 + 1.
         Dim realTime(63) As Byte
         realTime(0) = &H50
         realTime(1) = &H45
@@ -90,11 +91,13 @@ Public Class DataLoggerTests
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(allControls(c)))
     End Function
 
-    <Fact>
-    Public Sub LoggedRunIsDownloadedAndLoadedForThePlot()
+    ''' <summary>Logs runs 1 to runs, opens the data window and returns its list of the controller's runs.</summary>
+    Private Function openRunList(ByVal runs As Integer) As ListView
         Directory.CreateDirectory(memory)
         Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", memory)
-        logRun()
+        For r As Integer = 1 To runs
+            logRun(r)
+        Next
         closer.Enabled = True
         ' The data window is a child of the main window, shown as at the program's start (its
         ' search question is answered No here).
@@ -112,11 +115,20 @@ Public Class DataLoggerTests
 
         Dim menus As MenuStrip = main.Controls.OfType(Of MenuStrip)().Single()
         CType(menus.Items(4), ToolStripMenuItem).DropDownItems(0).PerformClick()
-        Dim setup As frmDataAcqSetup = solviDex.My.MyProject.Forms.frmDataAcqSetup
-        Dim runs As ListView = allControls(setup).OfType(Of ListView)().Single(Function(l) l.Columns.Count = 4)
+        Return allControls(solviDex.My.MyProject.Forms.frmDataAcqSetup).OfType(Of ListView)().Single(Function(l) l.Columns.Count = 4)
+    End Function
+
+    ''' <summary>Selects the list's row (the list takes one at a time) and presses View Run on MAX5.</summary>
+    Private Sub viewRun(ByVal runs As ListView, ByVal row As Integer)
+        runs.Items(row).Selected = True
+        allControls(runs.FindForm()).OfType(Of Button)().Single(Function(b) b.Text = "View Run on MAX5").PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub LoggedRunIsDownloadedAndLoadedForThePlot()
+        Dim runs As ListView = openRunList(1)
         Assert.Equal({"Run 1", "16", "27"}, {runs.Items(0).Text, runs.Items(0).SubItems(2).Text, runs.Items(0).SubItems(3).Text})
-        runs.Items(0).Selected = True
-        allControls(setup).OfType(Of Button)().Single(Function(b) b.Text = "View Run on MAX5").PerformClick()
+        viewRun(runs, 0)
 
         Assert.Empty(messages)
         Assert.Single(Directory.GetFiles(memory, "*Run 1 *.nxData"))
@@ -130,6 +142,20 @@ Public Class DataLoggerTests
         Dim plot As frmPlot = solviDex.My.MyProject.Forms.frmPlot
         Assert.True(plot.Visible)
         Assert.Equal("Run 1", plot.Text)
+    End Sub
+
+    <Fact>
+    Public Sub RunPastTheEmptySlotIsDownloadedAfterAShortRunWasViewed()
+        ' Runs 1 to 3, the controller on run 1: rows Run 1, Run 3, Run 2 (the empty slot before Run 3).
+        Dim runs As ListView = openRunList(3)
+        Assert.Equal({"Run 1", "Run 3", "Run 2"}, runs.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
+        viewRun(runs, 0)
+        viewRun(runs, 2)
+
+        Assert.Empty(messages)
+        ' Run 2's own pages 32 to 42: sample 10 at 4100 rpm.
+        Assert.Equal(4100.0F, frmGlobal.dataAcqData.y(frmGlobal.LINE_INDEX_RPM).data(10))
+        Assert.Equal("Run 2", solviDex.My.MyProject.Forms.frmPlot.Text)
     End Sub
 
 End Class

@@ -65,6 +65,7 @@ Public Class DialogTests
         Finally
             Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", Nothing)
             learn.Dispose()
+            Directory.Delete(memory, True)
         End Try
     End Sub
 
