@@ -4,28 +4,16 @@
 ''' View Run on MAX5).
 ''' </summary>
 Public Class DataLoggerTests
-    Implements IDisposable
+    Inherits StandInControllerTest
 
-    Private memory As String = Path.Combine(Path.GetTempPath(), "solviDex-tests-" & Guid.NewGuid().ToString("N"))
     Private savedDataDirectory As String
-    Private messages As New List(Of String)
-    Private WithEvents closer As New Timer With {.Interval = 50}
 
-    Private Sub closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles closer.Tick
-        For Each box As frmMsg In Application.OpenForms.OfType(Of frmMsg)().ToList()
-            messages.Add(box.myMessageString)
-            box.Close()
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        closer.Dispose()
+    Public Overrides Sub Dispose()
         solviDex.My.MyProject.Forms.frmMain.closeAllWindows()
         solviDex.My.MyProject.Forms.frmMain.myTimer.Enabled = False
         solviDex.My.MyProject.Forms.frmMain.Hide()
         If savedDataDirectory IsNot Nothing Then frmGlobal.dataDirectory = savedDataDirectory
-        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", Nothing)
-        Directory.Delete(memory, True)
+        MyBase.Dispose()
     End Sub
 
     ''' <summary>A 260-byte frame in the controller's memory: sync, the 256 data bytes, sync.</summary>
@@ -93,12 +81,9 @@ Public Class DataLoggerTests
 
     ''' <summary>Logs runs 1 to runs, opens the data window and returns its list of the controller's runs.</summary>
     Private Function openRunList(ByVal runs As Integer) As ListView
-        Directory.CreateDirectory(memory)
-        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", memory)
         For r As Integer = 1 To runs
             logRun(r)
         Next
-        closer.Enabled = True
         ' The data window is a child of the main window, shown as at the program's start (its
         ' search question is answered No here).
         Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain
@@ -108,8 +93,7 @@ Public Class DataLoggerTests
         savedDataDirectory = frmGlobal.dataDirectory
         frmGlobal.dataDirectory = memory & "/"
         Directory.CreateDirectory(memory & "/\")
-        frmCom.findTheEcu(False)
-        main.myTimer.Enabled = False
+        findController()
         messages.Clear()
         frmGlobal.dataAcqData.y(frmGlobal.LINE_INDEX_HEATER).enable = False
 

@@ -3,28 +3,11 @@
 ''' .nxb file's records one by one; the controller keeps them in flash.bin.
 ''' </summary>
 Public Class FirmwareTests
-    Implements IDisposable
+    Inherits StandInControllerTest
 
-    Private memory As String = Path.Combine(Path.GetTempPath(), "solviDex-tests-" & Guid.NewGuid().ToString("N"))
-    Private messages As New List(Of String)
-    Private WithEvents closer As New Timer With {.Interval = 50}
-
-    ''' <summary>Answers Yes to every question and closes every other box, noting its text.</summary>
-    Private Sub closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles closer.Tick
-        For Each box As frmMsg In Application.OpenForms.OfType(Of frmMsg)().ToList()
-            messages.Add(box.myMessageString)
-            If box.myMessageType = myMsgBoxType.YesNo Then
-                box.yesButton.PerformClick()
-            Else
-                box.Close()
-            End If
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        closer.Dispose()
-        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", Nothing)
-        Directory.Delete(memory, True)
+    ''' <summary>The update asks before it starts: every question is answered Yes.</summary>
+    Public Sub New()
+        answerYes = True
     End Sub
 
     ''' <summary>
@@ -49,11 +32,9 @@ Public Class FirmwareTests
     ''' gives back the loader's progress text.
     ''' </summary>
     Private Function updateFirmware(ByVal fileName As String) As String
+        findController()
         Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain
-        frmCom.findTheEcu(False)
-        main.myTimer.Enabled = False
         frmGlobal.firmwareUpdateFileName = fileName
-        closer.Enabled = True
         Dim progress As String = Nothing
         Dim driver As New Timer With {.Interval = 50}
         AddHandler driver.Tick, Sub()
@@ -72,9 +53,6 @@ Public Class FirmwareTests
 
     <Fact>
     Public Sub NxbRecordsAreUploadedToTheControllersFlash()
-        Directory.CreateDirectory(memory)
-        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", memory)
-
         Dim progress As String = updateFirmware(writeNxb("Express Max5"))
 
         Assert.Contains("Upload Success!", progress)
@@ -90,8 +68,6 @@ Public Class FirmwareTests
 
     <Fact>
     Public Sub WrongFileIsRefusedBeforeTheControllerIsErased()
-        Directory.CreateDirectory(memory)
-        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", memory)
         Dim flash As String = Path.Combine(memory, "flash.bin")
         File.WriteAllBytes(flash, {1, 2, 3})
 

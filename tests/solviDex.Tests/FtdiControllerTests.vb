@@ -3,34 +3,7 @@
 ''' fresh folder for each test.
 ''' </summary>
 Public Class FtdiControllerTests
-    Implements IDisposable
-
-    Private memory As String
-    Private messages As New List(Of String)
-    Private WithEvents closer As New Timer With {.Interval = 50}
-
-    ''' <summary>Answers every message box the program raises, noting its text.</summary>
-    Private Sub closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles closer.Tick
-        For Each box As frmMsg In Application.OpenForms.OfType(Of frmMsg)().ToList()
-            messages.Add(box.myMessageString)
-            box.Close()
-        Next
-    End Sub
-
-    Private Sub findController()
-        memory = Path.Combine(Path.GetTempPath(), "solviDex-tests-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(memory)
-        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", memory)
-                Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain
-        frmCom.findTheEcu(False)
-        main.myTimer.Enabled = False
-        closer.Enabled = True
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        closer.Dispose()
-        If memory IsNot Nothing Then Directory.Delete(memory, True)
-    End Sub
+    Inherits StandInControllerTest
 
     <Fact>
     Public Sub HelloFindsTheControllerOnline()

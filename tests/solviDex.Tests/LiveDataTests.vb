@@ -4,14 +4,11 @@
 ''' main window's status bar.
 ''' </summary>
 Public Class LiveDataTests
-    Implements IDisposable
+    Inherits StandInControllerTest
 
-    Private memory As String = Path.Combine(Path.GetTempPath(), "solviDex-tests-" & Guid.NewGuid().ToString("N"))
-
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         solviDex.My.MyProject.Forms.frmMain.myTimer.Enabled = False
-        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", Nothing)
-        Directory.Delete(memory, True)
+        MyBase.Dispose()
     End Sub
 
     ''' <summary>A 64-byte frame, sync bytes at both ends, with the given bytes set.</summary>
@@ -29,8 +26,6 @@ Public Class LiveDataTests
 
     <Fact>
     Public Sub PolledFramesShowInTheStatusBar()
-        Directory.CreateDirectory(memory)
-        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", memory)
         Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain
         ' Real-time frame: data acquisition state 3 (running) in byte 40.
         writeFrame("realtime.bin", 40, 3)

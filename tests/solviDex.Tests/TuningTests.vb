@@ -3,33 +3,11 @@
 ''' through its own controls, with the stand-in controller (a fresh memory folder) behind them.
 ''' </summary>
 Public Class TuningTests
-    Implements IDisposable
-
-    Private memory As String = Path.Combine(Path.GetTempPath(), "solviDex-tests-" & Guid.NewGuid().ToString("N"))
-    Private messages As New List(Of String)
-    Private WithEvents closer As New Timer With {.Interval = 50, .Enabled = True}
-
-    ''' <summary>Answers every message box the program raises, noting its text.</summary>
-    Private Sub closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles closer.Tick
-        For Each box As frmMsg In Application.OpenForms.OfType(Of frmMsg)().ToList()
-            messages.Add(box.myMessageString)
-            box.Close()
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        closer.Dispose()
-        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", Nothing)
-        If Directory.Exists(memory) Then Directory.Delete(memory, True)
-    End Sub
+    Inherits StandInControllerTest
 
     <Fact>
     Public Sub FinalPercentTypedInOutput1ReachesTheController()
-        Directory.CreateDirectory(memory)
-        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", memory)
-        Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain
-        frmCom.findTheEcu(False)
-        main.myTimer.Enabled = False
+        findController()
         Dim tune As Byte = frmGlobal.engineData.tuneIndex
         frmGlobal.engineData.stage(0, tune).enable = 1
         frmGlobal.engineData.stage(4, tune).enable = 0

@@ -1,0 +1,42 @@
+''' <summary>
+''' Base of the tests that run the program against the stand-in controller: each test gets a fresh
+''' memory folder (SOLVIDEX_CONTROLLER_DIR), and every message box the program raises is closed
+''' (a question answered Yes when answerYes is set), its text noted in messages.
+''' </summary>
+Public MustInherit Class StandInControllerTest
+    Implements IDisposable
+
+    Protected memory As String = Path.Combine(Path.GetTempPath(), "solviDex-tests-" & Guid.NewGuid().ToString("N"))
+    Protected messages As New List(Of String)
+    Protected answerYes As Boolean
+    Private WithEvents closer As New Timer With {.Interval = 50, .Enabled = True}
+
+    Public Sub New()
+        Directory.CreateDirectory(memory)
+        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", memory)
+    End Sub
+
+    Private Sub closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles closer.Tick
+        For Each box As frmMsg In Application.OpenForms.OfType(Of frmMsg)().ToList()
+            messages.Add(box.myMessageString)
+            If answerYes And box.myMessageType = myMsgBoxType.YesNo Then
+                box.yesButton.PerformClick()
+            Else
+                box.Close()
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Finds the controller, the program's main window made first, its poll timer left off.</summary>
+    Protected Sub findController()
+        Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain
+        frmCom.findTheEcu(False)
+        main.myTimer.Enabled = False
+    End Sub
+
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
+        closer.Dispose()
+        Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", Nothing)
+        Directory.Delete(memory, True)
+    End Sub
+End Class
