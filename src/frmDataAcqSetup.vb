@@ -169,7 +169,7 @@ Public Class frmDataAcqSetup
             myButton(BUTTON_INDEX_GET).Enabled = True
             myButton(BUTTON_INDEX_ERASE).Enabled = True
         End If
-        ' fixDirectory takes dataDirectory by reference and appends a backslash, which every file
+        ' fixDirectory takes dataDirectory by reference and appends a path separator, which every file
         ' path built in this form relies on.
         fixDirectory(dataDirectory)
         currentDirectoryLabel.Text = dataDirectory
@@ -1377,7 +1377,7 @@ Public Class frmDataAcqSetup
                     totalTime = " (" & maxTimeArray(myIndex).ToString("F0") & " sec)"
                     myDir = dataDirectory
                     baseFileName = .SelectedItems(0).Text
-                    ' dataDirectory already ends with a backslash from fixDirectory. The name
+                    ' dataDirectory already ends with a path separator from fixDirectory. The name
                     ' takes the form "Run 3 MM_dd_yyyy (60 sec).nxData".
                     fileName = dataDirectory & baseFileName & fileNameSaveTime & totalTime & ".nxData"
 
@@ -1742,7 +1742,7 @@ Public Class frmDataAcqSetup
 
         ' Newest write time first.
         For Each x In sortedFiles.Reverse
-            fileName = (x.ToString)
+            fileName = (x.Name)
             fileName2 = fileName.ToLower()
             index = fileName2.IndexOf(".nxdata")
             ' The extension test ignores case. A file named only .nxData gives index 0 and is left
@@ -1776,7 +1776,7 @@ Public Class frmDataAcqSetup
             Dim selectedDirectory = FolderBrowserDialog1.SelectedPath
             fixDirectory(selectedDirectory)
             currentDirectoryLabel.Text = selectedDirectory
-            ' dataDirectory takes the label text, which already has the trailing backslash from
+            ' dataDirectory takes the label text, which already has the trailing separator from
             ' fixDirectory.
             dataDirectory = currentDirectoryLabel.Text
         End If
@@ -1791,7 +1791,7 @@ Public Class frmDataAcqSetup
         ' GetChar counts from 1, so length selects the last character; an empty name raises an
         ' exception.
         char1 = GetChar(dirName, length)
-        If char1 <> "\" Then dirName = dirName & "\"
+        If char1 <> Path.DirectorySeparatorChar Then dirName = dirName & Path.DirectorySeparatorChar
     End Sub
 
 End Class

@@ -450,7 +450,7 @@ Module frmGlobal
     End If
     tuneDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
     If tuneDirectory <> "" Then
-      tuneDirectory = tuneDirectory & "\ZalvaDex\"
+      tuneDirectory = tuneDirectory & IO.Path.DirectorySeparatorChar & "ZalvaDex" & IO.Path.DirectorySeparatorChar
       If My.Computer.FileSystem.DirectoryExists(tuneDirectory) Then
       Else
         IO.Directory.CreateDirectory(tuneDirectory)

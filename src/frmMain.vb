@@ -932,7 +932,7 @@ Public Class frmMain
 
         End If
 
-        ToolStripButton1.Visible = frmGlobal.ecuOnline And Not frmGlobal.ecuInBootModeFlag
+        ToolStripButton1.Visible = False
 
         Dim DataAcqString As String = ""
         ' These are the controller's data-acquisition state codes 0 to 10; any other value shows
@@ -1215,6 +1215,7 @@ Public Class frmMain
         ' Tune 0 ends up active on the controller and highlighted here, whatever tuneIndex held
         ' before.
         frmCom.manageTune(1, tuneIndex)  'Set up and select the tuneIndex
+        frmGlobal.engineData.tuneIndex = tuneIndex
         setTuneButtonColor(tuneIndex)
         If readOk Then readOk = com.writeWaterMeth()
         If readOk Then readOk = com.writeWheelie()
@@ -2187,6 +2188,7 @@ Public Class frmMain
             End While
             tuneIndex = 0
             frmCom.manageTune(1, tuneIndex)
+            frmGlobal.engineData.tuneIndex = tuneIndex
             If status = comStatus.ok Then status = frmCom.readConfig()
             If status = comStatus.ok Then status = frmCom.readWaterMeth()
             If status = comStatus.ok Then status = frmCom.readWheelie()
@@ -2243,6 +2245,8 @@ Public Class frmMain
     ''' </summary>
     Public Sub setupAllWindows()
         Dim openFlag As Boolean
+
+        frmGlobal.updateUnitStrings()
 
         For winAllCount As Integer = 1 To 14
             openFlag = frmGlobal.saveWindow(winAllCount).open

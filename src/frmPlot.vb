@@ -1143,7 +1143,7 @@ Public Class frmPlot
         If saveData.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
             fileName = saveData.FileName
             'get directory by stripping path of filename
-            dataDirectory = Path.GetDirectoryName(fileName)
+            dataDirectory = Path.GetDirectoryName(fileName) & Path.DirectorySeparatorChar
             SWriteFile = New StreamWriter(fileName)
             'write header
             With SWriteFile
