@@ -88,19 +88,22 @@ Public Class DataLoggerTests
         ' search question is answered No here).
         Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain
         main.Show()
-        ' The data folder, set after the start has read it from the settings. fixDirectory
-        ' appends a backslash, which Mono takes as part of a name: the files land in memory.
+        ' The data folder, set after the start has read it from the settings.
         savedDataDirectory = frmGlobal.dataDirectory
-        frmGlobal.dataDirectory = memory & "/"
-        Directory.CreateDirectory(memory & "/\")
+        frmGlobal.dataDirectory = memory & Path.DirectorySeparatorChar
         findController()
         messages.Clear()
         frmGlobal.dataAcqData.y(frmGlobal.LINE_INDEX_HEATER).enable = False
 
-        Dim menus As MenuStrip = main.Controls.OfType(Of MenuStrip)().Single()
-        CType(menus.Items(4), ToolStripMenuItem).DropDownItems(0).PerformClick()
+        openDataWindow()
         Return allControls(solviDex.My.MyProject.Forms.frmDataAcqSetup).OfType(Of ListView)().Single(Function(l) l.Columns.Count = 4)
     End Function
+
+    ''' <summary>Data Acquisition > Setup/View Data.</summary>
+    Private Sub openDataWindow()
+        Dim menus As MenuStrip = solviDex.My.MyProject.Forms.frmMain.Controls.OfType(Of MenuStrip)().Single()
+        CType(menus.Items(4), ToolStripMenuItem).DropDownItems(0).PerformClick()
+    End Sub
 
     ''' <summary>Selects the list's row (the list takes one at a time) and presses View Run on MAX5.</summary>
     Private Sub viewRun(ByVal runs As ListView, ByVal row As Integer)
@@ -140,6 +143,29 @@ Public Class DataLoggerTests
         ' Run 2's own pages 32 to 42: sample 10 at 4100 rpm.
         Assert.Equal(4100.0F, frmGlobal.dataAcqData.y(frmGlobal.LINE_INDEX_RPM).data(10))
         Assert.Equal("Run 2", solviDex.My.MyProject.Forms.frmPlot.Text)
+    End Sub
+
+    <Fact>
+    Public Sub DownloadedRunsAreListedAndViewedOnThePC()
+        Dim runs As ListView = openRunList(2)
+        viewRun(runs, 0)
+        viewRun(runs, 1)
+        openDataWindow()
+
+        Dim form As Form = runs.FindForm()
+        Dim pcRuns As ListView = allControls(form).OfType(Of ListView)().Single(Function(l) l.Columns.Count = 1)
+        Dim names() As String = pcRuns.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).OrderBy(Function(n) n).ToArray()
+        Assert.Equal(2, names.Length)
+        Assert.StartsWith("Run 1 ", names(0))
+        Assert.StartsWith("Run 2 ", names(1))
+        Assert.Equal(names, Directory.GetFiles(memory, "*.nxData").Select(Function(f) Path.GetFileNameWithoutExtension(f)).OrderBy(Function(n) n).ToArray())
+
+        pcRuns.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = names(0)).Selected = True
+        allControls(form).OfType(Of Button)().Single(Function(b) b.Text = "View Run on PC").PerformClick()
+
+        Assert.Empty(messages)
+        Assert.Equal(3100.0F, frmGlobal.dataAcqData.y(frmGlobal.LINE_INDEX_RPM).data(10))
+        Assert.Equal("PC File Plot: " & names(0), solviDex.My.MyProject.Forms.frmPlot.Text)
     End Sub
 
 End Class

@@ -8,6 +8,7 @@ Public Class LiveDataTests
 
     Public Overrides Sub Dispose()
         solviDex.My.MyProject.Forms.frmMain.myTimer.Enabled = False
+        solviDex.My.MyProject.Forms.frmMain.Hide()
         MyBase.Dispose()
     End Sub
 
@@ -50,6 +51,45 @@ Public Class LiveDataTests
         Assert.Contains("MAX5 Temperature 86", shown())
         Assert.Contains("Data Acquisition: Running", shown())
         Assert.True(frmGlobal.ecuOnline)
+    End Sub
+
+    ''' <summary>
+    ''' Display > Data Window after Find Controller, with the controller set to MAP in kPa and speed
+    ''' in KPH: the seeded sensor values show in the controller's units, without Input Config opened.
+    ''' </summary>
+    <Fact>
+    Public Sub DataWindowShowsSensorValuesInTheControllersUnits()
+        Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain
+        ' Config frame: speed on (byte 4) in KPH (5), MAP on (7) in kPa (9).
+        Dim config(89) As Byte
+        config(0) = &H50
+        config(1) = &H45
+        config(4) = 1
+        config(5) = CByte(frmGlobal.DISPLAY_KPH)
+        config(7) = 1
+        config(9) = CByte(frmGlobal.PRESSURE_UNITS_KPA)
+        config(88) = &H45
+        config(89) = &H50
+        File.WriteAllBytes(Path.Combine(memory, "config.bin"), config)
+        ' Sensor frame: speed 655 tenths in bytes 15-16.
+        writeFrame("sensors.bin", 15, 2, 16, 143)
+
+        ' The data window is a child of the main window, shown as at the program's start.
+        main.Show()
+        main.FindEcu(False, False)
+        CType(main.Controls.OfType(Of MenuStrip)().Single().Items(3), ToolStripMenuItem).DropDownItems(0).PerformClick()
+        Dim data As frmData = solviDex.My.MyProject.Forms.frmData
+        Dim cells As Func(Of String()) = Function() data.Controls.OfType(Of DataGridView)().Single().Rows.Cast(Of DataGridViewRow)() _
+            .SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value))).ToArray()
+        Dim clock As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+        Do While Not cells().Contains("65.5 KPH") And clock.ElapsedMilliseconds < 3000
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+
+        Assert.Contains("65.5 KPH", cells())
+        Assert.Contains(cells(), Function(c) c IsNot Nothing AndAlso c.EndsWith(" kPa"))
+        data.Close()
     End Sub
 
 End Class

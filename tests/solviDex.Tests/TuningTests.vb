@@ -44,4 +44,30 @@ Public Class TuningTests
         heater.Close()
     End Sub
 
+    ''' <summary>
+    ''' Find Controller reads every tune and selects tune 1 on the controller: after Tune #3 was
+    ''' chosen, the program's tune and its lit button follow the controller back to tune 1.
+    ''' </summary>
+    <Fact>
+    Public Sub FindControllerAfterTune3LeavesTune1Selected()
+        Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain
+        findController()
+        main.menuTune3Button.PerformClick()
+        Assert.Equal(New Byte() {2}, File.ReadAllBytes(Path.Combine(memory, "tune.bin")))
+
+        main.FindEcu(False, False)
+        ' The status bar's poll lights the program's tune.
+        Dim clock As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+        Do While main.menuTune1Button.BackColor <> Color.LimeGreen And clock.ElapsedMilliseconds < 3000
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        main.myTimer.Enabled = False
+
+        Assert.Equal(New Byte() {0}, File.ReadAllBytes(Path.Combine(memory, "tune.bin")))
+        Assert.Equal(CByte(0), frmGlobal.engineData.tuneIndex)
+        Assert.Equal(Color.LimeGreen, main.menuTune1Button.BackColor)
+        Assert.Equal(SystemColors.Control, main.menuTune3Button.BackColor)
+    End Sub
+
 End Class
