@@ -17,7 +17,7 @@ Public Class DataLoggerTests
     End Sub
 
     ''' <summary>A 260-byte frame in the controller's memory: sync, the 256 data bytes, sync.</summary>
-    Private Sub writeFrame(ByVal name As String, ByVal data() As Byte)
+    Private Overloads Sub writeFrame(ByVal name As String, ByVal data() As Byte)
         Dim frame(259) As Byte
         frame(0) = &H50
         frame(1) = &H45

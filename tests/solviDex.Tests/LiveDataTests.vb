@@ -12,19 +12,6 @@ Public Class LiveDataTests
         MyBase.Dispose()
     End Sub
 
-    ''' <summary>A 64-byte frame, sync bytes at both ends, with the given bytes set.</summary>
-    Private Sub writeFrame(ByVal name As String, ByVal ParamArray offsetAndValue() As Integer)
-        Dim frame(63) As Byte
-        frame(0) = &H50
-        frame(1) = &H45
-        frame(62) = &H45
-        frame(63) = &H50
-        For i As Integer = 0 To UBound(offsetAndValue) Step 2
-            frame(offsetAndValue(i)) = CByte(offsetAndValue(i + 1))
-        Next
-        File.WriteAllBytes(Path.Combine(memory, name), frame)
-    End Sub
-
     <Fact>
     Public Sub PolledFramesShowInTheStatusBar()
         Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain

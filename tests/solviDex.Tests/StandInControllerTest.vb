@@ -34,6 +34,19 @@ Public MustInherit Class StandInControllerTest
         main.myTimer.Enabled = False
     End Sub
 
+    ''' <summary>A 64-byte frame in the controller's memory, sync bytes at both ends, with the given bytes set.</summary>
+    Protected Sub writeFrame(ByVal name As String, ByVal ParamArray offsetAndValue() As Integer)
+        Dim frame(63) As Byte
+        frame(0) = &H50
+        frame(1) = &H45
+        frame(62) = &H45
+        frame(63) = &H50
+        For i As Integer = 0 To UBound(offsetAndValue) Step 2
+            frame(offsetAndValue(i)) = CByte(offsetAndValue(i + 1))
+        Next
+        File.WriteAllBytes(Path.Combine(memory, name), frame)
+    End Sub
+
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
         closer.Dispose()
         Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", Nothing)
