@@ -81,11 +81,7 @@ Public Class ControllerWindowTests
         clickMenu(1, "Advanced Diagnostics")
         Dim grid As DataGridView = solviDex.My.MyProject.Forms.frmAdvancedDiagnostics.dataGrid
         Dim shown As Func(Of Integer, Integer, String) = Function(column, row) CStr(grid.Item(column, row).FormattedValue)
-        Dim clock As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
-        Do While shown(1, 2) <> "250" And clock.ElapsedMilliseconds < 3000
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
+        waitFor(Function() shown(1, 2) = "250")
 
         ' Output 1: current and bits, interrupt current (signed), bits and count, limit.
         Assert.Equal({"250", "291", "-5", "512", "7", "400"}, {shown(1, 2), shown(2, 2), shown(1, 3), shown(2, 3), shown(3, 3), shown(1, 4)})

@@ -101,8 +101,7 @@ Public Class DataLoggerTests
 
     ''' <summary>Data Acquisition > Setup/View Data.</summary>
     Private Sub openDataWindow()
-        Dim menus As MenuStrip = solviDex.My.MyProject.Forms.frmMain.Controls.OfType(Of MenuStrip)().Single()
-        CType(menus.Items(4), ToolStripMenuItem).DropDownItems(0).PerformClick()
+        menuItem(solviDex.My.MyProject.Forms.frmMain, 4, 0).PerformClick()
     End Sub
 
     ''' <summary>Selects the list's row (the list takes one at a time) and presses View Run on MAX5.</summary>

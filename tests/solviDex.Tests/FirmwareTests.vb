@@ -46,8 +46,7 @@ Public Class FirmwareTests
                                     loader.Close()
                                 End Sub
         driver.Start()
-        Dim menus As MenuStrip = main.Controls.OfType(Of MenuStrip)().Single()
-        CType(menus.Items(5), ToolStripMenuItem).DropDownItems(0).PerformClick()
+        menuItem(main, 5, 0).PerformClick()
         Return progress
     End Function
 

@@ -26,11 +26,7 @@ Public Class LiveDataTests
         Assert.True(main.myTimer.Enabled)
         Dim status As StatusStrip = main.Controls.OfType(Of StatusStrip)().Single()
         Dim shown As Func(Of String) = Function() String.Join("|", status.Items.Cast(Of ToolStripItem)().Select(Function(s) s.Text))
-        Dim clock As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
-        Do While Not shown().Contains("Battery Voltage 12.6") And clock.ElapsedMilliseconds < 3000
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
+        waitFor(Function() shown().Contains("Battery Voltage 12.6"))
 
         Assert.Equal(12.64F, frmGlobal.realTimeData.batteryVoltage.cal, 3)
         Assert.Equal(CByte(3), frmGlobal.realTimeData.dataAcqEvent)
@@ -64,15 +60,11 @@ Public Class LiveDataTests
         ' The data window is a child of the main window, shown as at the program's start.
         main.Show()
         main.FindEcu(False, False)
-        CType(main.Controls.OfType(Of MenuStrip)().Single().Items(3), ToolStripMenuItem).DropDownItems(0).PerformClick()
+        menuItem(main, 3, 0).PerformClick()
         Dim data As frmData = solviDex.My.MyProject.Forms.frmData
         Dim cells As Func(Of String()) = Function() data.Controls.OfType(Of DataGridView)().Single().Rows.Cast(Of DataGridViewRow)() _
             .SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value))).ToArray()
-        Dim clock As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
-        Do While Not cells().Contains("65.5 KPH") And clock.ElapsedMilliseconds < 3000
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
+        waitFor(Function() cells().Contains("65.5 KPH"))
 
         Assert.Contains("65.5 KPH", cells())
         Assert.Contains(cells(), Function(c) c IsNot Nothing AndAlso c.EndsWith(" kPa"))

@@ -5,12 +5,6 @@
 Public Class MainMenuTests
     Inherits StandInControllerTest
 
-    ''' <summary>A menu item of the main window, menu and item counted from 0 in the order setupForm adds them.</summary>
-    Private Function menuItem(ByVal main As frmMain, ByVal menu As Integer, ByVal item As Integer) As ToolStripItem
-        Dim menus As MenuStrip = main.Controls.OfType(Of MenuStrip)().Single()
-        Return CType(menus.Items(menu), ToolStripMenuItem).DropDownItems(item)
-    End Function
-
     ''' <summary>
     ''' File > Exit closes the main window, whose disposal writes the layout file; the next start
     ''' reads it with ReadConfigFile, as frmMain_Load does. The window is not the application's

@@ -47,6 +47,21 @@ Public MustInherit Class StandInControllerTest
         File.WriteAllBytes(Path.Combine(memory, name), frame)
     End Sub
 
+    ''' <summary>Lets the program's timers run until the condition holds, three seconds at most.</summary>
+    Protected Sub waitFor(ByVal condition As Func(Of Boolean))
+        Dim clock As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+        Do While Not condition() And clock.ElapsedMilliseconds < 3000
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
+    ''' <summary>A menu item of the main window, menu and item counted from 0 in the order setupForm adds them.</summary>
+    Protected Function menuItem(ByVal main As frmMain, ByVal menu As Integer, ByVal item As Integer) As ToolStripItem
+        Dim menus As MenuStrip = main.Controls.OfType(Of MenuStrip)().Single()
+        Return CType(menus.Items(menu), ToolStripMenuItem).DropDownItems(item)
+    End Function
+
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
         closer.Dispose()
         Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", Nothing)

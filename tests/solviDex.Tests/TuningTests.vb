@@ -57,11 +57,7 @@ Public Class TuningTests
 
         main.FindEcu(False, False)
         ' The status bar's poll lights the program's tune.
-        Dim clock As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
-        Do While main.menuTune1Button.BackColor <> Color.LimeGreen And clock.ElapsedMilliseconds < 3000
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
+        waitFor(Function() main.menuTune1Button.BackColor = Color.LimeGreen)
         main.myTimer.Enabled = False
 
         Assert.Equal(New Byte() {0}, File.ReadAllBytes(Path.Combine(memory, "tune.bin")))
