@@ -126,13 +126,14 @@ Public Class frmAdvanced
 
     End Sub
     Private Function pickColor(ByVal inColor As Color) As Color
-        Dim myColorDialog As New ColorDialog
-        myColorDialog.Color = inColor
-        ' On Cancel the incoming colour is returned, so the caller writes back an unchanged value.
-        If myColorDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            Return myColorDialog.Color
-        Else : Return inColor
-        End If
+        Using myColorDialog As New ColorDialog
+            myColorDialog.Color = inColor
+            ' On Cancel the incoming colour is returned, so the caller writes back an unchanged value.
+            If myColorDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
+                Return myColorDialog.Color
+            Else : Return inColor
+            End If
+        End Using
 
     End Function
     Private Sub colorButtonClick(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -258,14 +258,15 @@ Public Class frmAdvancedDiagnostics
 
                     ' show no status
                     For rowLoop = 0 To .RowCount - 1
-                        ' After the unit has been online, column 2 holds bits values, so column 3
-                        ' of those rows is dashed too; column 2 keeps its last value.
+                        ' After the unit has been online, column 2 holds bits values, numbers that
+                        ' are compared as text, so column 3 of those rows is dashed too; column 2
+                        ' keeps its last value.
                         If .Item(0, rowLoop).Value <> "" Then
                             .Item(1, rowLoop).Value = "--"
                             .Item(1, rowLoop).Style.BackColor = Color.Black
                             .Item(1, rowLoop).Style.ForeColor = Color.White
                         End If
-                        If .Item(2, rowLoop).Value <> "" Then
+                        If CStr(.Item(2, rowLoop).Value) <> "" Then
                             .Item(3, rowLoop).Value = "--"
                             .Item(3, rowLoop).Style.BackColor = Color.Black
                             .Item(3, rowLoop).Style.ForeColor = Color.White

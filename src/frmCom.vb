@@ -175,7 +175,7 @@ Module frmCom
 
     End Function
 
-    Public Function sendReceiveEcuData(ByVal outData() As Byte, ByVal outDataLength As UInteger, ByRef inData() As Byte, ByVal inDataLength As UInteger) As Boolean
+    Public Function sendReceiveEcuData(ByVal outData() As Byte, ByVal outDataLength As UInteger, ByRef inData() As Byte, ByVal inDataLength As UInteger, Optional ByVal timeOutSeconds As Double = 2) As Boolean
         Dim ftStatus As FTD2XX_NET.FTDI.FT_STATUS
         Dim numBytesWritten As UInteger
         Dim numBytesAvailable As UInteger
@@ -195,14 +195,15 @@ Module frmCom
         numBytesAvailable = 0
         timeBegin = DateAndTime.Timer
         ' Busy-polls the driver's receive count with no sleep until inDataLength bytes are queued
-        ' or two seconds pass. Read is only called once the full count is waiting.
+        ' or timeOutSeconds (two unless given) pass. Read is only called once the full count is
+        ' waiting.
         Do While (numBytesAvailable < inDataLength) And Not timeOutFlag
             ftDevice.GetRxBytesAvailable(numBytesAvailable)
             timeNow = DateAndTime.Timer
             ' Timer counts seconds since midnight. The "timeNow < 2" test ends the wait once the
             ' clock wraps past midnight, where timeBegin + 2 could never be reached. It also ends
             ' any wait started in the first two seconds after midnight.
-            If timeNow > (timeBegin + 2) Or timeNow < 2 Then
+            If timeNow > (timeBegin + timeOutSeconds) Or timeNow < 2 Then
                 timeOutFlag = True
             End If
         Loop
@@ -374,7 +375,7 @@ Module frmCom
         Dim sendStatus As Boolean
         sendStatus = False
         outputData(0) = &H1E
-        sendReceiveEcuData(outputData, 1, inputData, 1)
+        sendStatus = sendReceiveEcuData(outputData, 1, inputData, 1)
 
         Return sendStatus
     End Function
@@ -1294,11 +1295,12 @@ Module frmCom
         Dim bytesSaved As UInt16
         If ecuOnline Then
             frmMain.Cursor = Cursors.WaitCursor
-            ' The read timeout is raised to 10 s while the controller saves and put back to 1 s
-            ' afterwards. The reply is 6 bytes: sync, byte count high and low, sync.
+            ' The read timeout, and the wait for the reply, are raised to 10 s while the controller
+            ' saves; the read timeout is put back to 1 s afterwards. The reply is 6 bytes: sync,
+            ' byte count high and low, sync.
             ftStatus = ftDevice.SetTimeouts(10000, 1000)
             outputData(0) = &HB
-            sendReceiveEcuData(outputData, 1, inputData, 6)
+            sendReceiveEcuData(outputData, 1, inputData, 6, 10)
             ftStatus = ftDevice.SetTimeouts(1000, 1000)
             If ecuOnline Then
                 syncType = checkSync(6, inputData)
@@ -1489,7 +1491,7 @@ Module frmCom
         If ecuOnline Then
             outputData(0) = &H2B
             readDataAcqHeader = sendReceiveEcuData(outputData, 1, inputData, 260)
-            MsgBox("readDataAcqHeader Error")
+            If Not readDataAcqHeader Then MsgBox("readDataAcqHeader Error")
             If readDataAcqHeader Then
                 readDataAcqHeader = checkSync(260, inputData)
                 If readDataAcqHeader Then

@@ -1780,8 +1780,9 @@ Public Class frmConfig
             frmGlobal.engineData.speedUnits = k
             Call com.writeConfig()
             ' A units change here relabels only; this handler does not rescale the stored speed
-            ' limits.
+            ' limits. setupEnables locks again the rows that updateUnits enabled.
             Call updateUnits()
+            Call setupEnables()
         End If
     End Sub
 
@@ -1867,6 +1868,7 @@ Public Class frmConfig
             Call com.writeConfig()
             Call loadData()
             Call updateUnits()
+            Call setupEnables()
         End If
     End Sub
 
@@ -2128,7 +2130,7 @@ Public Class frmConfig
         End With
 
         ' Tab order is fixed: Setup 0, RPM 1, TPS 2, MAP 3, Lambda 4, Speed 5, N2O Pressure 6,
-        ' then Input A to C at 7 to 9. userText_LostFocus depends on this order.
+        ' then Input A to C at 7 to 9.
         ctrlTab = New Windows.Forms.TabPage
         configTabControl.Controls.Add(ctrlTab)
         ctrlTab.Text = "Setup"
@@ -2214,7 +2216,7 @@ Public Class frmConfig
                 userText(xx, yy) = New MyTextBox
                 With userText(xx, yy)
                     .TextAlign = HorizontalAlignment.Center
-                    ' The Tag is the field, 0 to 3; the input is taken from the selected tab.
+                    ' The Tag is the field, 0 to 3; the input is taken from the box's frame.
                     .Tag = yy
                     ' Volt fields accept 0 to 5; value fields accept ±1000000.
                     If yy = 0 Or yy = 1 Then
@@ -2271,6 +2273,8 @@ Public Class frmConfig
             fnt = New Font(tabControl.Font, FontStyle.Regular)
             e.Graphics.DrawString(tabName, fnt, Brushes.Black, rtf, objFormat)
         End If
+        fnt.Dispose()
+        objFormat.Dispose()
     End Sub
 
     Private Sub pressureTextLostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -2409,11 +2413,10 @@ Public Class frmConfig
         ' This handler reads Text rather than myValue.
         f = CSng(DirectCast(sender, MyTextBox).Text)
         newBool = False
-        ' The input number comes from the selected tab, not from the sender. Tabs 7, 8 and 9 are
-        ' Input A, B and C because setupTab adds seven sensor tabs first. The Tag only holds the
-        ' field: 0 is volt 1, 1 is volt 2, 2 is value 1, 3 is value 2. Adding or reordering tabs
-        ' before the inputs changes which input gets written.
-        j = configTabControl.SelectedIndex - 7
+        ' The input number is the index of the frame that holds the sender, so it stays right
+        ' when focus leaves the box after another tab is selected. The Tag only holds the field:
+        ' 0 is volt 1, 1 is volt 2, 2 is value 1, 3 is value 2.
+        j = Array.IndexOf(userFrame, DirectCast(sender, MyTextBox).Parent)
         If setupFlag Then
             Return
         End If

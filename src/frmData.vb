@@ -281,6 +281,8 @@ Public Class frmData
                 newColCount = 14
             Case 22 To 24
                 newColCount = 16
+            Case 25 To 27
+                newColCount = 18
             Case Else
                 MsgBox("frmData: Fix this")
         End Select
@@ -497,8 +499,8 @@ Public Class frmData
                 End If
             Else
                 myLabel(0).Text = "AFR Control Retard "
-                If (frmGlobal.engineData.stage(2, frmGlobal.engineData.tuneIndex).rampType = 1) Then
-                    myLabel(0).Text &= " (Time " & frmGlobal.realTimeData.solenoidTime(2).ToString("F2") & " sec)"
+                If (frmGlobal.engineData.stage(4, frmGlobal.engineData.tuneIndex).rampType = 1) Then
+                    myLabel(0).Text &= " (Time " & frmGlobal.realTimeData.solenoidTime(4).ToString("F2") & " sec)"
                 End If
             End If
         Else

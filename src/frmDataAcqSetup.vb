@@ -483,31 +483,31 @@ Public Class frmDataAcqSetup
         Dim XXX As Boolean
         '
         'open the file
-        Dim br As New BinaryReader(File.Open(fileName, FileMode.Open))
-        ' File layout is an Int32 sample count, 256 Int16 header words, then per sample one time
-        ' Single and 19 channel Singles (80 bytes). 100 samples take 4 + 512 + 8000 = 8516 bytes.
-        frmGlobal.dataAcqData.nMax = br.ReadInt32
-        ' The upper index is the stored count minus 2; a stored count of 100 loads samples 0 to
-        ' 98.
-        frmGlobal.dataAcqData.nMax = frmGlobal.dataAcqData.nMax - 2
-        For ii As Integer = 0 To UBound(headerFlags)
-            headerFlags(ii) = br.ReadInt16
-        Next
-        ReDim frmGlobal.dataAcqData.time(frmGlobal.dataAcqData.nMax)
-        ReDim frmGlobal.dataAcqData.header(frmGlobal.dataAcqData.nMax)
-        ' y needs at least 19 entries, because the read loop fills y(0) to y(18).
-        For ii As Integer = 0 To UBound(frmGlobal.dataAcqData.y)
-            ReDim frmGlobal.dataAcqData.y(ii).data(frmGlobal.dataAcqData.nMax)
-        Next
-        XXX = False
-
-        For i = 0 To frmGlobal.dataAcqData.nMax
-            frmGlobal.dataAcqData.time(i) = br.ReadSingle
-            For j = 0 To 18
-                frmGlobal.dataAcqData.y(j).data(i) = br.ReadSingle
+        Using br As New BinaryReader(File.Open(fileName, FileMode.Open))
+            ' File layout is an Int32 sample count, 256 Int16 header words, then per sample one time
+            ' Single and 19 channel Singles (80 bytes). 100 samples take 4 + 512 + 8000 = 8516 bytes.
+            frmGlobal.dataAcqData.nMax = br.ReadInt32
+            ' The upper index is the stored count minus 2; a stored count of 100 loads samples 0 to
+            ' 98.
+            frmGlobal.dataAcqData.nMax = frmGlobal.dataAcqData.nMax - 2
+            For ii As Integer = 0 To UBound(headerFlags)
+                headerFlags(ii) = br.ReadInt16
             Next
-        Next
-        br.Close()
+            ReDim frmGlobal.dataAcqData.time(frmGlobal.dataAcqData.nMax)
+            ReDim frmGlobal.dataAcqData.header(frmGlobal.dataAcqData.nMax)
+            ' y needs at least 19 entries, because the read loop fills y(0) to y(18).
+            For ii As Integer = 0 To UBound(frmGlobal.dataAcqData.y)
+                ReDim frmGlobal.dataAcqData.y(ii).data(frmGlobal.dataAcqData.nMax)
+            Next
+            XXX = False
+
+            For i = 0 To frmGlobal.dataAcqData.nMax
+                frmGlobal.dataAcqData.time(i) = br.ReadSingle
+                For j = 0 To 18
+                    frmGlobal.dataAcqData.y(j).data(i) = br.ReadSingle
+                Next
+            Next
+        End Using
         '
         'figure out what data was collected and save it   for later
         decodeHeaderBlock()

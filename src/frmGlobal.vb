@@ -635,9 +635,9 @@ Module frmGlobal
     engineData.pressureCalHigh = pressureToEcuUnits(1600.0!, engineData.pressureType, engineData.pressureUnitsType, True)
     engineData.pressureCalLow = pressureToEcuUnits(0.0!, engineData.pressureType, engineData.pressureUnitsType, True)
     engineData.pressureTimeOut = timeToEcuUnits(0.1!)
-    ' pickMapCalValues writes only mapCalLow and mapCalHigh, so the pressureCalLow and
-    ' pressureCalHigh values set just above are left unchanged by this call.
-    pickMapCalValues(engineData.pressureType, engineData.pressureUnitsType)
+    ' For any type other than PRESSURE_TYPE_USER this replaces the two pressureCal values set
+    ' above; with PRESSURE_TYPE_NX_1 in psi they end as the same 0 and 1600.
+    pickPressureCalValues(engineData.pressureType, engineData.pressureUnitsType)
     engineData.heaterEnable = 0
     engineData.heaterEnableChannel = CByte(INPUT_CHANNEL_NOT_USED)
     engineData.heaterPressureSetpoint = 1000 ' psi

@@ -189,6 +189,7 @@ Public Class frmHeaterControl
                     Case Is = INPUT_CHANNEL_NOT_USED
                         myLabel(2).Text = "Pressure " & realTimeData.pressure.cal.ToString("F0") 'places the reading into the voltage units text box
                         myLabel(3).Text = "Current " & realTimeData.hearterCurrentUnits.ToString("F1") & " amps"
+                        myLabel(4).Text = ""
                         ' 99 marks that there is no user analog input to read.
                         pNumber = 99
                     Case Is = INPUT_CHANNEL_A1
@@ -207,6 +208,7 @@ Public Class frmHeaterControl
                         pNumber = 2
                     Case Else
                         myLabel(2).Text = "Unknown"
+                        pNumber = 99
                 End Select
                 If pNumber <> 99 Then
                     myLabel(2).Text = "Pressure " & realTimeData.pressure.cal.ToString("F0") & " psi"

@@ -460,7 +460,7 @@ Public Class frmMain
         frmWaterMethControl.Visible = False
         'Wheelie Control Window
         frmWheelieControl.MdiParent = Me
-        frmWaterMethControl.Visible = False
+        frmWheelieControl.Visible = False
         'Heater Control Window
         frmHeaterControl.MdiParent = Me
         frmHeaterControl.Visible = False

@@ -835,6 +835,7 @@ Public Class frmPlot
                 For j = 0 To UBound(myAxis.lines)
                     If myAxis.lines(j).defined = True Then
                         If myAxis.lines(j).enable = True Then
+                            myPen.Dispose()
                             myPen = New Pen(myAxis.lines(j).foreColor, myAxis.lines(j).thickness)
                             index = j 'get index outside of routine
                             For i = myAxis.indexMin To myAxis.indexMax - 1
@@ -863,6 +864,7 @@ Public Class frmPlot
                 For j = 0 To UBound(myAxis.lines)
                     If myAxis.lines(j).defined = True Then
                         If myAxis.lines(j).enable = True Then
+                            myPen.Dispose()
                             myPen = New Pen(myAxis.lines(j).foreColor, myAxis.lines(j).thickness)
                             For i = 0 To UBound(myAxis.fullPlot.timeScreen) - 1
                                 e.DrawLine(myPen, myAxis.fullPlot.timeScreen(i), myAxis.fullPlot.yScreen(i, j), myAxis.fullPlot.timeScreen(i + 1), myAxis.fullPlot.yScreen(i + 1, j))
@@ -878,6 +880,10 @@ Public Class frmPlot
                 e.DrawRectangle(axisPen, graphRect)
             End If
         End If
+        axisPen.Dispose()
+        myPen.Dispose()
+        gridPen.Dispose()
+        brush.Dispose()
     End Sub
 
     Private Sub DrawCursor(ByVal e As System.Drawing.Graphics)
@@ -928,6 +934,8 @@ Public Class frmPlot
             ' only trigger a refresh.
             updateValues()
         End If
+        myPen1.Dispose()
+        myPen2.Dispose()
     End Sub
 
     Private Sub menuZoomIn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuZoomIn.Click

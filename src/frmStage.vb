@@ -1014,6 +1014,7 @@ Public Class frmStage
             GraphPath.AddLine(graphData.xData(m), graphData.yGrid(0), graphData.xData(0), graphData.yGrid(0))
 
             e.FillPath(plotFillBrush2, GraphPath) ' fill the path
+            GraphPath.Dispose()
 
             For k = 0 To m - 1
                 e.DrawLine(plotLinePen, graphData.xData(k), graphData.yData(k), graphData.xData(k + 1), graphData.yData(k + 1))
@@ -1068,6 +1069,7 @@ Public Class frmStage
                 e.FillPolygon(DisplayCursorBrush, points2)
                 e.DrawLine(plotCursorPen, graphData.xCursor(0), graphData.yCursor(0), graphData.xCursor(1), graphData.yCursor(1))
             End If
+            DisplayCursorBrush.Dispose()
         End If
         Me.ResumeLayout()
     End Sub
@@ -1335,12 +1337,12 @@ Public Class frmStage
         Dim k As Integer
 
         nn = UBound(frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).percentArray)
+        undoSave()
 
         For k = 0 To nn
             incrementValue = ((frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).percentEnd - frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).percentStart) / nn) * k
             frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).percentArray(k) = frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).percentStart + incrementValue
         Next k
-        undoSave()
         loadData()
         com.writeStage(myIndex, frmGlobal.engineData.tuneIndex)
     End Sub
@@ -1493,7 +1495,6 @@ Public Class frmStage
         Dim temp(nn) As Short
         Dim k As Integer
 
-        SmoothButton.Enabled = False
         undoSave()
 
         For k = 0 To nn
@@ -1504,6 +1505,8 @@ Public Class frmStage
             frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).percentArray(k) = CShort((temp(k - 1) + 3 * temp(k) + temp(k + 1)) / 5)
         Next k
         loadData()
+        ' After loadData, whose setupEnables enables the button again.
+        SmoothButton.Enabled = False
         com.writeStage(myIndex, frmGlobal.engineData.tuneIndex)
         ' The button stays disabled for one second after each smoothing pass.
         Timer1.Interval = 1000

@@ -482,6 +482,7 @@ Public Class frmWaterMethControl
             myPath.AddLine(graphData.xData(n), graphData.yData(n), graphData.xData(n), graphData.yGrid(0))
             myPath.AddLine(graphData.xData(n), graphData.yGrid(0), graphData.xData(0), graphData.yGrid(0))
             e.FillPath(plotFillBrush2, myPath)
+            myPath.Dispose()
             '
             ' draw ramp graph data
             For i = 0 To n - 1
@@ -540,6 +541,7 @@ Public Class frmWaterMethControl
                 e.DrawLine(plotCursorPen, graphData.xCursor(0), graphData.yCursor(0), graphData.xCursor(1), graphData.yCursor(1))
 
             End If
+            myBrush.Dispose()
 
         End If
         '
@@ -811,9 +813,6 @@ Public Class frmWaterMethControl
         Dim i, n As Integer
         n = UBound(engineData.waterMethControl.percentArray)
         Dim tempArray(n) As Int16
-        ' The button stays disabled until Timer1 fires one second later, so repeated clicks cannot
-        ' send smoothing passes back to back.
-        SmoothButton.Enabled = False
         undoSave()
         ' Copy first so each point is smoothed from the original neighbours, not ones already
         ' changed in this pass.
@@ -826,6 +825,9 @@ Public Class frmWaterMethControl
             engineData.waterMethControl.percentArray(i) = (tempArray(i - 1) + 3 * tempArray(i) + tempArray(i + 1)) / 5
         Next
         loadData()
+        ' The button stays disabled until Timer1 fires one second later, so repeated clicks cannot
+        ' send smoothing passes back to back. loadData's setupEnables enabled it again.
+        SmoothButton.Enabled = False
         writeWaterMeth()
         '
         ' setup timer

@@ -676,6 +676,7 @@ Public Class frmWheelieControl
             MyPath.AddLine(graphData.xData(N), graphData.yData(N), graphData.xData(N), graphData.yGrid(0))
             MyPath.AddLine(graphData.xData(N), graphData.yGrid(0), graphData.xData(0), graphData.yGrid(0))
             e.FillPath(plotFillBrush2, MyPath)
+            MyPath.Dispose()
 
             For i = 0 To N - 1
 
@@ -733,6 +734,7 @@ Public Class frmWheelieControl
                 e.FillPolygon(myBrush, myPolygon)
                 e.DrawLine(plotCursorPen, graphData.xCursor(0), graphData.yCursor(0), graphData.xCursor(1), graphData.yCursor(1))
             End If
+            myBrush.Dispose()
         End If
 
         Me.ResumeLayout()
@@ -962,11 +964,11 @@ Public Class frmWheelieControl
         Dim x As Single
 
         n = UBound(engineData.wheelieControl.percentArray)
+        undoSave()
         For i = 0 To n
             x = (engineData.wheelieControl.percentEnd - engineData.wheelieControl.percentStart) / n * i
             engineData.wheelieControl.percentArray(i) = engineData.wheelieControl.percentStart + x
         Next
-        undoSave()
         Call loadData()
         Call writeWheelie()
     End Sub
@@ -1040,9 +1042,6 @@ Public Class frmWheelieControl
         n = UBound(engineData.wheelieControl.percentArray)
         ReDim tempArray(n)
 
-        ' The button stays disabled until Timer1 fires.
-        SmoothButton.Enabled = False
-
         'save a copy of the current array
         undoSave()
 
@@ -1059,6 +1058,8 @@ Public Class frmWheelieControl
         Next
 
         Call loadData()
+        ' The button stays disabled until Timer1 fires; loadData's setupEnables enabled it again.
+        SmoothButton.Enabled = False
         Call writeWheelie()
 
 

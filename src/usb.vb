@@ -141,10 +141,11 @@ Module usb
                 '	Open a handle to the device for reading and writing.
                 hidHandle = FileIO.CreateFile(myDevicePathName, FileIO.GENERIC_READ Or FileIO.GENERIC_WRITE, FileIO.FILE_SHARE_READ Or FileIO.FILE_SHARE_WRITE, IntPtr.Zero, FileIO.OPEN_EXISTING, 0, 0)
 
-                ' If this open fails, no FileStream is created, but the function still returns
-                ' True.
+                ' If this open fails, no FileStream is created and the device is not marked
+                ' detected, so the next exchange searches for it again.
                 If (hidHandle.IsInvalid) Then
                     '	The device is in use by another application.
+                    myDeviceDetected = False
                 Else
                     '	The device was detected.
 
@@ -170,6 +171,11 @@ Module usb
                     MyHid.FlushQueue(hidHandle)
 
                 End If
+            Else
+                ' Without the notifications the zero-access handle is closed and the device is
+                ' not marked detected.
+                hidHandle.Close()
+                myDeviceDetected = False
             End If
         Else
             'The hardware or driver may not be installed.
@@ -397,6 +403,8 @@ Module usb
 
     Public Sub CloseCommunications()
         '	**************************************
+        ' FindTheHid registers again when it finds the device, so this registration ends here.
+        MyDeviceManagement.StopReceivingDeviceNotifications(deviceNotificationHandle)
         If Not (fileStreamdevicedata Is Nothing) Then
             fileStreamdevicedata.Close()
         End If

@@ -23,4 +23,8 @@ Public Class DeviceManagement
         deviceNotificationHandle = formHandle
         Return True
     End Function
+
+    ''' <summary>Ends a registration; the stand-in sends no notifications, so there is nothing to stop.</summary>
+    Public Sub StopReceivingDeviceNotifications(ByVal deviceNotificationHandle As IntPtr)
+    End Sub
 End Class

@@ -87,6 +87,13 @@ Public Class ControllerWindowTests
         Assert.Equal({"250", "291", "-5", "512", "7", "400"}, {shown(1, 2), shown(2, 2), shown(1, 3), shown(2, 3), shown(3, 3), shown(1, 4)})
         ' Output 4: current and interrupt count.
         Assert.Equal({"99", "9"}, {shown(1, 17), shown(3, 18)})
+
+        ' The poll's read of this frame timed out: offline, then the grid is updated, and it dashes
+        ' the values it showed.
+        main.myTimer.Enabled = False
+        frmGlobal.ecuOnline = False
+        solviDex.My.MyProject.Forms.frmAdvancedDiagnostics.updateForm()
+        Assert.Equal({"--", "--"}, {shown(1, 2), shown(3, 2)})
     End Sub
 
     ''' <summary>

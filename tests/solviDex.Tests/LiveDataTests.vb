@@ -71,4 +71,48 @@ Public Class LiveDataTests
         data.Close()
     End Sub
 
+    ''' <summary>
+    ''' With all five outputs, the three inputs, every sensor and wheelie control on, the Data
+    ''' Window holds their 26 items in nine name and value column pairs.
+    ''' </summary>
+    <Fact>
+    Public Sub DataWindowHoldsEveryItemWithEverythingOn()
+        Dim main As frmMain = solviDex.My.MyProject.Forms.frmMain
+        Dim before As engineDataType = frmGlobal.engineData
+        Dim stages(,) As stageType = CType(before.stage.Clone(), stageType(,))
+        Dim users() As userType = before.user.ToArray()
+        Dim savedWindows() As windowType = frmGlobal.saveWindow.ToArray()
+        main.Show()
+        With frmGlobal.engineData
+            For i As Integer = 0 To 4
+                .stage(i, .tuneIndex).enable = 1
+            Next
+            For i As Integer = 0 To 2
+                .user(i).enable = 1
+            Next
+            .tpsEnable = 1
+            .rpmEnable = 1
+            .mapEnable = 1
+            .pressureEnable = 1
+            .lambdaEnable = 1
+            .speedEnable = 1
+            .wheelieControl.enable = 1
+        End With
+
+        menuItem(main, 3, 0).PerformClick()
+        Dim grid As DataGridView = solviDex.My.MyProject.Forms.frmData.Controls.OfType(Of DataGridView)().Single()
+        Dim columns As Integer = grid.ColumnCount
+        ' The 26th item, Input C, is the second of the ninth pair.
+        Dim lastValue As String = CStr(grid(17, 1).Value)
+        solviDex.My.MyProject.Forms.frmData.Close()
+        ' The program's settings put back as they were.
+        frmGlobal.engineData = before
+        frmGlobal.saveWindow = savedWindows
+        frmGlobal.engineData.stage = stages
+        frmGlobal.engineData.user = users
+
+        Assert.Equal(18, columns)
+        Assert.NotEmpty(lastValue)
+    End Sub
+
 End Class

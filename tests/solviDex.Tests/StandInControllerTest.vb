@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Base of the tests that run the program against the stand-in controller: each test gets a fresh
 ''' memory folder (SOLVIDEX_CONTROLLER_DIR), and every message box the program raises is closed
-''' (a question answered Yes when answerYes is set), its text noted in messages.
+''' (a question answered Yes when answerYes is set), its text (a plain MsgBox's caption) noted in
+''' messages.
 ''' </summary>
 Public MustInherit Class StandInControllerTest
     Implements IDisposable
@@ -24,6 +25,11 @@ Public MustInherit Class StandInControllerTest
             Else
                 box.Close()
             End If
+        Next
+        ' A plain MsgBox, which Mono shows as its own form, is closed too, its caption noted.
+        For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+            messages.Add(box.Text)
+            box.Close()
         Next
     End Sub
 

@@ -31,6 +31,70 @@ Public Class TuningTests
         output1.Close()
     End Sub
 
+    ''' <summary>Undo after Reset to Straight Line brings back the curve as it was before the reset.</summary>
+    <Fact>
+    Public Sub UndoAfterResetRestoresTheEditedCurve()
+        findController()
+        Dim tune As Byte = frmGlobal.engineData.tuneIndex
+        Dim before As stageType = frmGlobal.engineData.stage(0, tune)
+        before.percentArray = before.percentArray.ToArray()
+        Dim savedWindows() As windowType = frmGlobal.saveWindow.ToArray()
+        frmGlobal.engineData.stage(0, tune).enable = 1
+        Dim output1 As New frmStage(0)
+        output1.setupWindow()
+        Dim boxes = output1.rampFrame.Controls.OfType(Of MyTextBox)().ToList()
+        Dim finalPercent = boxes.Single(Function(b) CInt(b.Tag) = 1)
+        finalPercent.Focus()
+        Application.DoEvents()
+        finalPercent.Text = "80"
+        boxes.Single(Function(b) CInt(b.Tag) = 0).Focus()
+        Application.DoEvents()
+        Dim edited() As Short = frmGlobal.engineData.stage(0, tune).percentArray.ToArray()
+
+        output1.ResetButton.PerformClick()
+        Dim straight() As Short = frmGlobal.engineData.stage(0, tune).percentArray.ToArray()
+        output1.undoButton.PerformClick()
+        Dim undone() As Short = frmGlobal.engineData.stage(0, tune).percentArray.ToArray()
+        output1.Close()
+        ' The program's settings put back as they were.
+        frmGlobal.engineData.stage(0, tune) = before
+        frmGlobal.saveWindow = savedWindows
+
+        Assert.NotEqual(edited, straight)
+        Assert.Equal(edited, undone)
+    End Sub
+
+    ''' <summary>
+    ''' Input Config: a value typed in Input B's box goes to Input B when focus leaves the box after
+    ''' another tab (Setup) was selected.
+    ''' </summary>
+    <Fact>
+    Public Sub InputValueTypedBeforeChangingTabGoesToItsInput()
+        findController()
+        Dim before() As userType = frmGlobal.engineData.user.ToArray()
+        Dim savedWindows() As windowType = frmGlobal.saveWindow.ToArray()
+        frmGlobal.engineData.user(1).enable = 1
+        Dim config As New frmConfig()
+        config.setupWindow()
+        Dim tabs As TabControl = config.Controls.OfType(Of TabControl)().Single()
+        tabs.SelectedIndex = 8
+        Dim value1 As MyTextBox = tabs.TabPages(8).Controls(0).Controls.OfType(Of MyTextBox)().Single(Function(b) CInt(b.Tag) = 2)
+        value1.Focus()
+        Application.DoEvents()
+        value1.Text = "42"
+
+        tabs.SelectedIndex = 0
+        tabs.Focus()
+        Application.DoEvents()
+        Dim valueA As Single = frmGlobal.engineData.user(1).valueA
+        config.Close()
+        ' The program's settings put back as they were.
+        frmGlobal.engineData.user = before
+        frmGlobal.saveWindow = savedWindows
+
+        Assert.Equal(42.0F, valueA)
+    End Sub
+
     ''' <summary>"Chan C &lt; 2.5V" is the last entry of inputChannelArray, and a valid channel.</summary>
     <Fact>
     Public Sub HeaterShowsTheLastInputChannelWithoutDataError()
