@@ -7,14 +7,11 @@ Public Class ControllerWindowTests
     Inherits StandInControllerTest
 
     Private main As frmMain = solviDex.My.MyProject.Forms.frmMain
-    ''' <summary>The windows' open flags, which opening a window sets, put back after each test.</summary>
-    Private savedWindows() As windowType = frmGlobal.saveWindow.ToArray()
 
     Public Overrides Sub Dispose()
         main.closeAllWindows()
         main.myTimer.Enabled = False
         main.Hide()
-        frmGlobal.saveWindow = savedWindows
         MyBase.Dispose()
     End Sub
 

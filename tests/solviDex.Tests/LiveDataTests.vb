@@ -81,7 +81,6 @@ Public Class LiveDataTests
         Dim before As engineDataType = frmGlobal.engineData
         Dim stages(,) As stageType = CType(before.stage.Clone(), stageType(,))
         Dim users() As userType = before.user.ToArray()
-        Dim savedWindows() As windowType = frmGlobal.saveWindow.ToArray()
         main.Show()
         With frmGlobal.engineData
             For i As Integer = 0 To 4
@@ -107,7 +106,6 @@ Public Class LiveDataTests
         solviDex.My.MyProject.Forms.frmData.Close()
         ' The program's settings put back as they were.
         frmGlobal.engineData = before
-        frmGlobal.saveWindow = savedWindows
         frmGlobal.engineData.stage = stages
         frmGlobal.engineData.user = users
 

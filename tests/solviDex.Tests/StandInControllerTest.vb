@@ -10,6 +10,8 @@ Public MustInherit Class StandInControllerTest
     Protected memory As String = Path.Combine(Path.GetTempPath(), "solviDex-tests-" & Guid.NewGuid().ToString("N"))
     Protected messages As New List(Of String)
     Protected answerYes As Boolean
+    ''' <summary>The windows' open flags, which opening a window sets, put back after each test.</summary>
+    Private savedWindows() As windowType = frmGlobal.saveWindow.ToArray()
     Private WithEvents closer As New Timer With {.Interval = 50, .Enabled = True}
 
     Public Sub New()
@@ -70,6 +72,7 @@ Public MustInherit Class StandInControllerTest
 
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
         closer.Dispose()
+        frmGlobal.saveWindow = savedWindows
         Environment.SetEnvironmentVariable("SOLVIDEX_CONTROLLER_DIR", Nothing)
         Directory.Delete(memory, True)
     End Sub

@@ -38,7 +38,6 @@ Public Class TuningTests
         Dim tune As Byte = frmGlobal.engineData.tuneIndex
         Dim before As stageType = frmGlobal.engineData.stage(0, tune)
         before.percentArray = before.percentArray.ToArray()
-        Dim savedWindows() As windowType = frmGlobal.saveWindow.ToArray()
         frmGlobal.engineData.stage(0, tune).enable = 1
         Dim output1 As New frmStage(0)
         output1.setupWindow()
@@ -58,7 +57,6 @@ Public Class TuningTests
         output1.Close()
         ' The program's settings put back as they were.
         frmGlobal.engineData.stage(0, tune) = before
-        frmGlobal.saveWindow = savedWindows
 
         Assert.NotEqual(edited, straight)
         Assert.Equal(edited, undone)
@@ -72,7 +70,6 @@ Public Class TuningTests
     Public Sub InputValueTypedBeforeChangingTabGoesToItsInput()
         findController()
         Dim before() As userType = frmGlobal.engineData.user.ToArray()
-        Dim savedWindows() As windowType = frmGlobal.saveWindow.ToArray()
         frmGlobal.engineData.user(1).enable = 1
         Dim config As New frmConfig()
         config.setupWindow()
@@ -90,7 +87,6 @@ Public Class TuningTests
         config.Close()
         ' The program's settings put back as they were.
         frmGlobal.engineData.user = before
-        frmGlobal.saveWindow = savedWindows
 
         Assert.Equal(42.0F, valueA)
     End Sub
