@@ -1387,7 +1387,7 @@ Public Class frmMain
                 mywriter.Write(frmGlobal.engineData.speedSensorType)
                 'user channels
                 For i = 0 To 2
-                    k = CInt(i)
+                    k = i
                     mywriter.Write(frmGlobal.engineData.user(k).enable)
                     ' A String is written with a length prefix, so this block grows with the name
                     ' and every later field shifts with it.
@@ -1567,7 +1567,7 @@ Public Class frmMain
             ' Stage Data
 
             For i = 0 To 2
-                j = CInt(i)
+                j = i
                 k = 0
                 frmGlobal.engineData.stage(j, k).armType = bReader.ReadByte()
                 frmGlobal.engineData.stage(j, k).closedLoopEnable = bReader.ReadByte()
@@ -1630,7 +1630,7 @@ Public Class frmMain
                 For i = 0 To 2  'all three stages
 
                     j = 0
-                    k = CInt(i)
+                    k = i
 
                     m = 0
                     For sourceIndex = 0 To 20 Step 2
@@ -1760,7 +1760,7 @@ Public Class frmMain
             frmGlobal.engineData.speedSensorType = bReader.ReadByte()
             'user channels
             For i = 0 To 2
-                j = CInt(i)
+                j = i
                 frmGlobal.engineData.user(j).enable = bReader.ReadByte()
                 ' ReadString consumes the length prefix the writer put in front of the name.
                 frmGlobal.engineData.user(j).name = bReader.ReadString()
