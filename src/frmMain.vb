@@ -2466,7 +2466,6 @@ Public Class frmMain
     Public Sub Delay(ByVal delayTimeInTenthsOfSeconds As Integer)
 
         delayTimer.Interval = 100
-        Dim timerDoneFlag As Boolean = False
 
         'Start teh timer
 
@@ -2527,7 +2526,6 @@ Public Class frmMain
     Public Sub DelayMs(ByVal delayTimeInMs As Integer)
 
         Timer3.Interval = 1
-        Dim timerDoneFlag As Boolean = False
 
         'Start teh timer
 
