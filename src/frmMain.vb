@@ -1263,7 +1263,7 @@ Public Class frmMain
         Const versionMajorFlag As Byte = 2
         Const versionMinorFlag As Byte = 1
         Dim versionString As String
-        Dim byteSstring As UInt16 = 0
+        Dim padWord As UInt16 = 0
 
         'initalize the File System Objects
         myFileInfo = New FileInfo(FileName)
@@ -1332,8 +1332,8 @@ Public Class frmMain
                 ' This UInt16 pad of 170 fills the slot that ReadData_V_2 reads into
                 ' speedPulsesPerMileLong as an Int16. The real pulse count is written later as its
                 ' own field and read back as UInt32, which replaces the pad value.
-                byteSstring = 170   'pad
-                mywriter.Write(byteSstring)  'pad
+                padWord = 170   'pad
+                mywriter.Write(padWord)  'pad
                 mywriter.Write(frmGlobal.engineData.speedTimeOut)
                 mywriter.Write(frmGlobal.engineData.speedUnits)
 
