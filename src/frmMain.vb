@@ -2612,8 +2612,8 @@ Public Class frmMain
     Public Sub setupStage4Type()
         ' Runs when stage4Type changes. Water/meth control and stage 3 are disabled in every tune
         ' and written back if they were enabled; then both windows are closed and their open flags
-        ' cleared. tempControllerType holds the tune index that is selected again afterwards.
-        Dim tempControllerType As Byte
+        ' cleared. savedTuneIndex holds the tune index that is selected again afterwards.
+        Dim savedTuneIndex As Byte
         Dim tuneIndex As Int32
 
         'close s4 user control
@@ -2623,7 +2623,7 @@ Public Class frmMain
         End If
 
         'close s4 on/off stage and save state
-        tempControllerType = frmGlobal.engineData.tuneIndex
+        savedTuneIndex = frmGlobal.engineData.tuneIndex
 
         For tuneIndex = 0 To UBound(frmGlobal.engineData.stage, 2) 'tunes
             frmCom.manageTune(1, tuneIndex)
@@ -2632,7 +2632,7 @@ Public Class frmMain
                 frmCom.writeStage(3, CByte(tuneIndex))
             End If
         Next
-        frmCom.manageTune(1, tempControllerType)
+        frmCom.manageTune(1, savedTuneIndex)
 
         'close and unregister windows if necessary
 
