@@ -1199,17 +1199,17 @@ Public Class frmMain
     ''' </summary>
     Private Sub sendDataToECU()
 
-        Dim readOk As Boolean = True
+        Dim writeOk As Boolean = True
         Dim tuneIndex As Byte
 
-        readOk = com.writeConfig()      'send all configuration info
+        writeOk = com.writeConfig()      'send all configuration info
         For tuneIndex = 0 To 2    'send all three tuneIndexes
-            If readOk Then frmCom.manageTune(1, tuneIndex) 'Set up and select the tuneIndex
-            If readOk Then readOk = com.writeStage(0, tuneIndex)       'send all 5 stages
-            If readOk Then readOk = com.writeStage(1, tuneIndex)
-            If readOk Then readOk = com.writeStage(2, tuneIndex)
-            If readOk Then readOk = com.writeStage(3, tuneIndex)
-            If readOk Then readOk = com.writeStage(4, tuneIndex)
+            If writeOk Then frmCom.manageTune(1, tuneIndex) 'Set up and select the tuneIndex
+            If writeOk Then writeOk = com.writeStage(0, tuneIndex)       'send all 5 stages
+            If writeOk Then writeOk = com.writeStage(1, tuneIndex)
+            If writeOk Then writeOk = com.writeStage(2, tuneIndex)
+            If writeOk Then writeOk = com.writeStage(3, tuneIndex)
+            If writeOk Then writeOk = com.writeStage(4, tuneIndex)
         Next
         tuneIndex = 0
         ' Tune 0 ends up active on the controller and highlighted here, whatever tuneIndex held
@@ -1217,10 +1217,10 @@ Public Class frmMain
         frmCom.manageTune(1, tuneIndex)  'Set up and select the tuneIndex
         frmGlobal.engineData.tuneIndex = tuneIndex
         setTuneButtonColor(tuneIndex)
-        If readOk Then readOk = com.writeWaterMeth()
-        If readOk Then readOk = com.writeWheelie()
-        If readOk Then readOk = com.writeUser()
-        If Not readOk Then
+        If writeOk Then writeOk = com.writeWaterMeth()
+        If writeOk Then writeOk = com.writeWheelie()
+        If writeOk Then writeOk = com.writeUser()
+        If Not writeOk Then
             myMsgBox("Data Write Error!", myMsgBoxType.Critical)
 
             Exit Sub
