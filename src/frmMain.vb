@@ -741,10 +741,10 @@ Public Class frmMain
         Dim outputMsg As String = ""
         Dim fiveVoltMsg As String = ""
 
-        If ((frmGlobal.realTimeData.systemError) And 1) <> 0 Then
+        If ((frmGlobal.realTimeData.systemError) And frmGlobal.SYSTEM_ERROR_POWER_BIT) <> 0 Then
             fiveVoltMsg = "System Lockout due to +5V sensor supply short circuit. " + vbCrLf + "Please check your wiring." + vbCrLf + vbCrLf
         End If
-        If ((frmGlobal.realTimeData.systemError) And 2) <> 0 Then
+        If ((frmGlobal.realTimeData.systemError) And frmGlobal.SYSTEM_ERROR_LOCKOUT_BIT) <> 0 Then
             outputMsg = "System LockOut due to output on time (>150sec)!" + vbCrLf + "Please cycle the power."
         End If
         If fiveVoltMsg <> "" Or outputMsg <> "" Then
