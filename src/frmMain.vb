@@ -158,7 +158,7 @@ Public Class frmMain
     Public Sub setupMenus()
 
         'water/meth control
-        If frmGlobal.engineData.stage4Type = 1 Then
+        If frmGlobal.engineData.stage4Type = frmGlobal.STAGE_TYPE_WATER_METH Then
             menuWaterMethControl.Visible = True
             menuStageFour.Visible = False
         Else
@@ -167,15 +167,15 @@ Public Class frmMain
         End If
         'MAX4 vs MAX5
         Select Case frmGlobal.engineData.controllerType
-            Case 1
+            Case frmGlobal.CONTROLLER_TYPE_SINGLE
                 menuStageAfr.Visible = False
                 menuStageOne.Visible = True
                 menuStageTwo.Visible = False
-            Case 0
+            Case frmGlobal.CONTROLLER_TYPE_DUAL
                 menuStageAfr.Visible = False
                 menuStageOne.Visible = True
                 menuStageTwo.Visible = True
-            Case 2
+            Case frmGlobal.CONTROLLER_TYPE_CLOSED_LOOP
                 menuStageAfr.Visible = True
                 menuStageOne.Visible = False
                 menuStageTwo.Visible = False
@@ -1022,7 +1022,7 @@ Public Class frmMain
     ''' stops reopening it.
     ''' </summary>
     Private Sub openStageTwo()
-        If (frmGlobal.engineData.controllerType = 1) Then
+        If (frmGlobal.engineData.controllerType = frmGlobal.CONTROLLER_TYPE_SINGLE) Then
             If (frmGlobal.engineData.stage(1, frmGlobal.engineData.tuneIndex).enable > 0) Then
                 myMsgBox("Do not configure Stage 2 when using a single 120 Amp stage!", myMsgBoxType.Critical)
             End If
@@ -1057,7 +1057,7 @@ Public Class frmMain
     ''' stage4Type 0 opens the Output 4 window; any other value opens Water/Meth Control instead.
     ''' </summary>
     Private Sub openStageFour()
-        If frmGlobal.engineData.stage4Type = 0 Then
+        If frmGlobal.engineData.stage4Type = frmGlobal.STAGE_TYPE_SINGLE Then
             frmStageFour.setupWindow()
             frmStageFour.BringToFront()
         Else
