@@ -1026,7 +1026,7 @@ Public Class frmMain
             If (frmGlobal.engineData.stage(1, frmGlobal.engineData.tuneIndex).enable > 0) Then
                 myMsgBox("Do not configure Stage 2 when using a single 120 Amp stage!", myMsgBoxType.Critical)
             End If
-            frmGlobal.saveWindow(2).open = False
+            frmGlobal.saveWindow(frmGlobal.frmStageTwoWindowNumber).open = False
         Else
             frmStageTwo.setupWindow()
             frmStageTwo.BringToFront()
@@ -2586,17 +2586,17 @@ Public Class frmMain
             ' The saved open flags are cleared too, so setupAllWindows does not reopen these
             ' windows.
             frmStageOne.Visible = False
-            frmGlobal.saveWindow(1).open = False
+            frmGlobal.saveWindow(frmGlobal.frmStageOneWindowNumber).open = False
         End If
 
         If frmStageTwo.Visible Then
             frmStageTwo.Visible = False
-            frmGlobal.saveWindow(2).open = False
+            frmGlobal.saveWindow(frmGlobal.frmStageTwoWindowNumber).open = False
         End If
 
         If frmStageAfr.Visible Then
             frmStageAfr.Visible = False
-            frmGlobal.saveWindow(5).open = False
+            frmGlobal.saveWindow(frmGlobal.frmStageAfrWindowNumber).open = False
         End If
 
         If frmData.Visible Then
@@ -2639,12 +2639,12 @@ Public Class frmMain
         If frmWaterMethControl.Visible Then
 
             frmWaterMethControl.Visible = False
-            frmGlobal.saveWindow(10).open = False
+            frmGlobal.saveWindow(frmGlobal.frmWaterMethControlWindowNumber).open = False
         End If
 
         If frmStageFour.Visible Then
             frmStageFour.Visible = False
-            frmGlobal.saveWindow(4).open = False
+            frmGlobal.saveWindow(frmGlobal.frmStageFourWindowNumber).open = False
         End If
 
         If frmData.Visible Then
