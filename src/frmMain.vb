@@ -1204,7 +1204,7 @@ Public Class frmMain
 
         writeOk = com.writeConfig()      'send all configuration info
         For tuneIndex = 0 To 2    'send all three tuneIndexes
-            If writeOk Then frmCom.manageTune(1, tuneIndex) 'Set up and select the tuneIndex
+            If writeOk Then frmCom.manageTune(frmGlobal.MANAGE_TUNE_COMMAND_LOAD, tuneIndex) 'Set up and select the tuneIndex
             If writeOk Then writeOk = com.writeStage(0, tuneIndex)       'send all 5 stages
             If writeOk Then writeOk = com.writeStage(1, tuneIndex)
             If writeOk Then writeOk = com.writeStage(2, tuneIndex)
@@ -1214,7 +1214,7 @@ Public Class frmMain
         tuneIndex = 0
         ' Tune 0 ends up active on the controller and highlighted here, whatever tuneIndex held
         ' before.
-        frmCom.manageTune(1, tuneIndex)  'Set up and select the tuneIndex
+        frmCom.manageTune(frmGlobal.MANAGE_TUNE_COMMAND_LOAD, tuneIndex)  'Set up and select the tuneIndex
         frmGlobal.engineData.tuneIndex = tuneIndex
         setTuneButtonColor(tuneIndex)
         If writeOk Then writeOk = com.writeWaterMeth()
@@ -2177,7 +2177,7 @@ Public Class frmMain
 
             tuneIndex = 0                            'do stage 1
             While tuneIndex <= 2
-                If status = comStatus.ok Then frmCom.manageTune(1, tuneIndex)
+                If status = comStatus.ok Then frmCom.manageTune(frmGlobal.MANAGE_TUNE_COMMAND_LOAD, tuneIndex)
                 If status = comStatus.ok Then status = frmCom.readStage(0, tuneIndex)
                 If status = comStatus.ok Then status = frmCom.readStage(1, tuneIndex)
                 If status = comStatus.ok Then status = frmCom.readStage(2, tuneIndex)
@@ -2187,7 +2187,7 @@ Public Class frmMain
                 tuneIndex = CType(tuneIndex + 1, Byte)
             End While
             tuneIndex = 0
-            frmCom.manageTune(1, tuneIndex)
+            frmCom.manageTune(frmGlobal.MANAGE_TUNE_COMMAND_LOAD, tuneIndex)
             frmGlobal.engineData.tuneIndex = tuneIndex
             If status = comStatus.ok Then status = frmCom.readConfig()
             If status = comStatus.ok Then status = frmCom.readWaterMeth()
@@ -2567,7 +2567,7 @@ Public Class frmMain
         Debug.Print("SetupControllerType: Type " & CStr(frmGlobal.engineData.controllerType))
         'turn off all stages - not that had been enabled
         For tuneRunIndex = 0 To UBound(frmGlobal.engineData.stage, 2)
-            frmCom.manageTune(1, tuneRunIndex)
+            frmCom.manageTune(frmGlobal.MANAGE_TUNE_COMMAND_LOAD, tuneRunIndex)
             For stageIndex = 0 To UBound(frmGlobal.engineData.stage, 1)
                 If (stageIndex < 2) Or (stageIndex = 4) Then
                     Debug.Print("enable " + CStr(stageIndex) + " " + CStr(tuneRunIndex) + " " + CStr(frmGlobal.engineData.stage(stageIndex, tuneRunIndex).enable))
@@ -2578,7 +2578,7 @@ Public Class frmMain
                 End If
             Next
         Next
-        frmCom.manageTune(1, tuneIndex)
+        frmCom.manageTune(frmGlobal.MANAGE_TUNE_COMMAND_LOAD, tuneIndex)
 
         'close and unregister windows if necessarys
 
@@ -2626,13 +2626,13 @@ Public Class frmMain
         savedTuneIndex = frmGlobal.engineData.tuneIndex
 
         For tuneIndex = 0 To UBound(frmGlobal.engineData.stage, 2) 'tunes
-            frmCom.manageTune(1, tuneIndex)
+            frmCom.manageTune(frmGlobal.MANAGE_TUNE_COMMAND_LOAD, tuneIndex)
             If frmGlobal.engineData.stage(3, tuneIndex).enable > 0 Then
                 frmGlobal.engineData.stage(3, tuneIndex).enable = 0
                 frmCom.writeStage(3, CByte(tuneIndex))
             End If
         Next
-        frmCom.manageTune(1, savedTuneIndex)
+        frmCom.manageTune(frmGlobal.MANAGE_TUNE_COMMAND_LOAD, savedTuneIndex)
 
         'close and unregister windows if necessary
 
@@ -2699,7 +2699,7 @@ Public Class frmMain
         ' Online, the controller is switched to the tune first; offline, only the local tuneIndex
         ' changes. setupAllWindows then refreshes the open windows for that tune.
         If frmGlobal.ecuOnline Then
-            frmCom.manageTune(1, 0)
+            frmCom.manageTune(frmGlobal.MANAGE_TUNE_COMMAND_LOAD, 0)
             frmGlobal.engineData.tuneIndex = 0
         Else
             'ECU not online- just change the local version of tuneIndex
@@ -2710,7 +2710,7 @@ Public Class frmMain
 
     Private Sub menuTune2Button_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles menuTune2Button.Click
         If frmGlobal.ecuOnline Then
-            frmCom.manageTune(1, 1)
+            frmCom.manageTune(frmGlobal.MANAGE_TUNE_COMMAND_LOAD, 1)
             frmGlobal.engineData.tuneIndex = 1
         Else
             'ECU not online- just change the local version of tuneIndex
@@ -2722,7 +2722,7 @@ Public Class frmMain
 
     Private Sub menuTune3Button_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles menuTune3Button.Click
         If frmGlobal.ecuOnline Then
-            frmCom.manageTune(1, 2)
+            frmCom.manageTune(frmGlobal.MANAGE_TUNE_COMMAND_LOAD, 2)
             frmGlobal.engineData.tuneIndex = 2
         Else
             'ECU not online- just change the local version of tuneIndex
