@@ -9,7 +9,7 @@ Public Class frmMain
     Public frmStageTwo As frmStage = New frmStage(1)
     Public frmStageThree As frmStage = New frmStage(2)
     Public frmStageFour As frmStage = New frmStage(3)
-    Public frmStageAfr As frmStage = New frmStage(4)
+    Public frmStageAfr As frmStage = New frmStage(frmGlobal.AFR_STAGE_INDEX)
 
     'Menu Strip components
     Dim myMenuStrip As MenuStrip
@@ -2569,7 +2569,7 @@ Public Class frmMain
         For tuneRunIndex = 0 To UBound(frmGlobal.engineData.stage, 2)
             frmCom.manageTune(frmGlobal.MANAGE_TUNE_COMMAND_LOAD, tuneRunIndex)
             For stageIndex = 0 To UBound(frmGlobal.engineData.stage, 1)
-                If (stageIndex < 2) Or (stageIndex = 4) Then
+                If (stageIndex < 2) Or (stageIndex = frmGlobal.AFR_STAGE_INDEX) Then
                     Debug.Print("enable " + CStr(stageIndex) + " " + CStr(tuneRunIndex) + " " + CStr(frmGlobal.engineData.stage(stageIndex, tuneRunIndex).enable))
                     If (frmGlobal.engineData.stage(stageIndex, tuneRunIndex).enable > 0) Then
                         frmGlobal.engineData.stage(stageIndex, tuneRunIndex).enable = 0
