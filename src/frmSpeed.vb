@@ -12,7 +12,7 @@ Public Class frmSpeed
     Private Sub frmSpeed_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
         If Me.Visible Then
             ' Speed units 0 counts pulses per mile; any other value counts per kilometer.
-            If frmGlobal.engineData.speedUnits = 0 Then
+            If frmGlobal.engineData.speedUnits = frmGlobal.DISPLAY_MPH Then
                 infoLabel.Text = "Drive exactly one mile, then press OK to store the pulses counted."
             Else
                 infoLabel.Text = "Drive exactly one kilometer, then press OK to store the pulses counted."
