@@ -8,7 +8,7 @@ Public Class frmAdvanced
     ''' entries.
     ''' </summary>
     Dim titleLabel(2) As Label
-    Dim nameCheck(18) As CheckBox
+    Dim rescaleCheck(18) As CheckBox
     Dim colorButton(18) As Button
     Dim limitsCheck(18) As CheckBox
     Sub New()
@@ -52,10 +52,10 @@ Public Class frmAdvanced
         titleLabel(2).Width = width2
         titleLabel(2).Height = 60
 
-        For i = 0 To UBound(nameCheck)
-            nameCheck(i) = New CheckBox
-            Me.Controls.Add(nameCheck(i))
-            With nameCheck(i)
+        For i = 0 To UBound(rescaleCheck)
+            rescaleCheck(i) = New CheckBox
+            Me.Controls.Add(rescaleCheck(i))
+            With rescaleCheck(i)
                 .Width = width1
                 .Text = ""
                 ' Checked is set before AddHandler, so loading the initial state does not write
@@ -63,7 +63,7 @@ Public Class frmAdvanced
                 .Checked = lineRescaleFlag(i)
                 ' The handlers read this row index back to pick the array entry to update.
                 .Tag = i
-                AddHandler .CheckedChanged, AddressOf nameCheck_CheckChanged
+                AddHandler .CheckedChanged, AddressOf rescaleCheck_CheckChanged
             End With
         Next i
 
@@ -114,14 +114,14 @@ Public Class frmAdvanced
 
         ' Places the checkbox near the column centre, e.g. 60 / 2 - 5 = 25 pixels in.
         offset = titleLabel(1).Width() / 2 - 5
-        For i = 0 To UBound(nameCheck)
-            nameCheck(i).Location = New Point(titleLabel(1).Left + offset, colorButton(i).Top + 4)
+        For i = 0 To UBound(rescaleCheck)
+            rescaleCheck(i).Location = New Point(titleLabel(1).Left + offset, colorButton(i).Top + 4)
         Next i
 
         offset = titleLabel(2).Width() / 2 - 5
         For i = 0 To UBound(limitsCheck)
             ' Uses the rescale checkbox Top so both checkboxes in a row line up.
-            limitsCheck(i).Location = New Point(titleLabel(2).Left + offset, nameCheck(i).Top)
+            limitsCheck(i).Location = New Point(titleLabel(2).Left + offset, rescaleCheck(i).Top)
         Next i
 
     End Sub
@@ -149,10 +149,10 @@ Public Class frmAdvanced
 
     End Sub
 
-    Private Sub nameCheck_CheckChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub rescaleCheck_CheckChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim index As Integer
         index = CType(sender, CheckBox).Tag
-        lineRescaleFlag(index) = nameCheck(index).Checked
+        lineRescaleFlag(index) = rescaleCheck(index).Checked
     End Sub
     Private Sub limitsCheck_CheckChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim index As Integer
