@@ -1656,7 +1656,6 @@ Public Class frmMain
     ''' replaced. Returns True only when 85 then 170 follow the 108 padding bytes.
     ''' </summary>
     Private Function ReadData_V_2(ByVal bReader As System.IO.BinaryReader, ByVal versionFlag As Byte) As Boolean
-        Dim tempArray1(20) As Short
         Dim goodFileFlag As Boolean
         Dim myByte1 As Byte
         Dim myByte2 As Byte
@@ -1876,7 +1875,6 @@ Public Class frmMain
         ' read only when myflag is True (import); major 2 is always read. Errors raised while
         ' opening the file or reading its header are not caught here.
         Dim myFileInfo As FileInfo
-        Dim versionFlag As Byte
         Dim versionMinorFlag As Byte
         Dim versionMajorFlag As Byte
         Dim versionString As String
@@ -1906,7 +1904,7 @@ Public Class frmMain
                 'Read file version
                 versionMajorFlag = myBinaryReader.ReadByte()
                 versionMinorFlag = myBinaryReader.ReadByte()
-                versionFlag = myBinaryReader.ReadByte()
+                myBinaryReader.ReadByte()
                 Select Case versionMajorFlag
                     Case 1
                         If myflag Then
@@ -2790,7 +2788,6 @@ Public Class frmMain
         Dim readStartLocationFound As Boolean
         Dim readStartLocationIndex As Integer
         Dim readEndLocationIndex As Integer
-        Dim readDone As Boolean
         Dim indexFileStart As Integer
 
         Dim openFileDialogData As New OpenFileDialog()
@@ -2831,15 +2828,13 @@ Public Class frmMain
                         ' header length; the offset arithmetic below relies on this count.
                         If readStartLocationIndex = UBound(byteStringSearch) Then
                             readStartLocationFound = True
-                            readDone = True
                         End If
                     Else
                         readStartLocationIndex = 0
-                        ' When no header is found before the limit, readDone stays False and the
-                        ' read below still starts at the last scanned offset.
+                        ' When no header is found before the limit, the read below still starts at
+                        ' the last scanned offset.
                         If readEndLocationIndex >= indexFileStart Then
                             readStartLocationFound = True
-                            readDone = False
                         End If
                     End If
                     readEndLocationIndex += 1
