@@ -3,7 +3,7 @@ Option Explicit On
 Public Class frmConfig
     Private WithEvents configTabControl As New System.Windows.Forms.TabControl
 
-    Dim ctrlTab, rpmTab, tpsTab, mapTab, lambdaTab, speedTab, pressureTab, configTab As System.Windows.Forms.TabPage
+    Dim ctrlTab, rpmTab, tpsTab, mapTab, lambdaTab, speedTab, pressureTab As System.Windows.Forms.TabPage
     Dim userTab(2) As Windows.Forms.TabPage
 
     Dim windowNumber As Integer
@@ -1809,7 +1809,6 @@ Public Class frmConfig
     ''' stoichiometric ratio.
     ''' </summary>
     Private Sub fixLambda()
-        Dim k As Byte
         Dim f, v As Single
         ' Stoichiometric air-fuel ratio for each fuel type. An unknown index falls back to the
         ' gasoline value, 14.7.
@@ -2385,7 +2384,7 @@ Public Class frmConfig
 
     Private Sub userNameText_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim k As Integer
-        Dim s, h As String
+        Dim s As String
         k = CInt(DirectCast(sender, MyStringBox).Tag)
         If setupFlag = True Then
             Exit Sub
