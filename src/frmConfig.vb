@@ -100,7 +100,7 @@ Public Class frmConfig
         Me.Text = "Input Config"
         ' This is the slot in frmGlobal.saveWindow for this form; Activated reports the same
         ' number as windowWithFocus.
-        windowNumber = 6
+        windowNumber = frmConfigWindowNumber
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.StartPosition = FormStartPosition.Manual
@@ -1146,7 +1146,7 @@ Public Class frmConfig
     End Sub
 
     Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        frmGlobal.windowWithFocus = 6
+        frmGlobal.windowWithFocus = frmConfigWindowNumber
     End Sub
 
     Private Sub frmStage_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
