@@ -310,7 +310,7 @@ Public Class frmConfig
         speedLabel(6).Text = frmGlobal.realTimeData.speed.unitStr
 
         ' Speed units 0 counts pulses per mile; any other value counts per kilometer.
-        If frmGlobal.engineData.speedUnits = 0 Then
+        If frmGlobal.engineData.speedUnits = DISPLAY_MPH Then
             speedLabel(0).Text = "Pulses per mile"
         Else
             speedLabel(0).Text = "Pulses per kilometer"
@@ -889,7 +889,7 @@ Public Class frmConfig
 
         ' Units type 1 is kPa, shown with one decimal and limited to ±2068. That is about the same
         ' span as ±300 psi (300 × 6.895 ≈ 2068).
-        If frmGlobal.engineData.mapUnitsType = 1 Then ' kpa
+        If frmGlobal.engineData.mapUnitsType = PRESSURE_UNITS_KPA Then ' kpa
             fmt = "F1"
             maxValue = 2068
             minValue = -2068
@@ -920,7 +920,7 @@ Public Class frmConfig
         Dim fmt As String
         fmt = "F0"
         ' Whole numbers in both units. ±4361 psi is about ±30000 kPa (4361 × 6.895 ≈ 30068).
-        If frmGlobal.engineData.pressureUnitsType = 1 Then ' kpa
+        If frmGlobal.engineData.pressureUnitsType = PRESSURE_UNITS_KPA Then ' kpa
             maxValue = 30000
             minValue = -30000
         Else
@@ -1371,7 +1371,7 @@ Public Class frmConfig
         ' MAP sensor types 1, 2 and 3 lock the two calibration rows and their unit labels, even
         ' while MAP is enabled. This must run after updateUnits, which enables those rows from
         ' mapEnable alone.
-        If frmGlobal.engineData.mapType = 1 Or frmGlobal.engineData.mapType = 2 Or frmGlobal.engineData.mapType = 3 Then
+        If frmGlobal.engineData.mapType = MAP_TYPE_GM_1 Or frmGlobal.engineData.mapType = MAP_TYPE_GM_2 Or frmGlobal.engineData.mapType = MAP_TYPE_GM_3 Then
             mapLabel(0).Enabled = False
             mapLabel(1).Enabled = False
             mapText(0).Enabled = False
@@ -1400,7 +1400,7 @@ Public Class frmConfig
         pressureCombo.Enabled = enableBool
 
         ' Only pressure type 0 leaves the two calibration rows and their unit labels enabled.
-        If frmGlobal.engineData.pressureType = 0 Then
+        If frmGlobal.engineData.pressureType = PRESSURE_TYPE_USER Then
             enableBool = True
         Else
             enableBool = False
@@ -1838,7 +1838,7 @@ Public Class frmConfig
         ' 294 / 14.7 = 20, and going back 20 × 14.7 = 294. CShort rounds to whole raw units, so a
         ' limit that does not divide evenly will not come back exactly. Only the range limits are
         ' converted; the 0 V and 5 V calibration values are left as they are.
-        If frmGlobal.engineData.lambdaUnitsType = 0 Then 'to lambda
+        If frmGlobal.engineData.lambdaUnitsType = DISPLAY_LAMBDA Then 'to lambda
             f = frmGlobal.engineData.lambdaRangeHigh / v
             frmGlobal.engineData.lambdaRangeHigh = CShort(f)
             f = frmGlobal.engineData.lambdaRangeLow / v
@@ -1913,7 +1913,7 @@ Public Class frmConfig
         ' value. The two factors are reciprocal (1.4503825 × 0.68947333 ≈ 1.0), so switching back
         ' and forth restores the stored numbers apart from CShort rounding. For example, 1000 ×
         ' 0.68947333 gives 689, and 689 × 1.4503825 gives 999.
-        If frmGlobal.engineData.mapUnitsType = 0 Then ' psi- kpa
+        If frmGlobal.engineData.mapUnitsType = PRESSURE_UNITS_PSI Then ' psi- kpa
             k = 1.4503825
         Else ' kpa - psi
             k = 0.68947333
@@ -1923,7 +1923,7 @@ Public Class frmConfig
 
         ' Calibration values are rescaled only for map type 0. Types 1 to 3 have their calibration
         ' rows locked in setupEnables.
-        If frmGlobal.engineData.mapType = 0 Then 'from psi
+        If frmGlobal.engineData.mapType = MAP_TYPE_USER Then 'from psi
             frmGlobal.engineData.mapCalHigh = CShort(frmGlobal.engineData.mapCalHigh * k)
             frmGlobal.engineData.mapCalLow = CShort(frmGlobal.engineData.mapCalLow * k)
         End If
@@ -1959,7 +1959,7 @@ Public Class frmConfig
         ' Same scheme as correctMap, with reciprocal factors (0.14503825 × 6.8947334 ≈ 1.0). For
         ' example, a stored 100 becomes CShort(689.47) = 689 when switching to units type 1, and
         ' 689 × 0.14503825 = 99.93 is stored as 100 when switching back.
-        If frmGlobal.engineData.pressureUnitsType = 0 Then ' psi from kpa
+        If frmGlobal.engineData.pressureUnitsType = PRESSURE_UNITS_PSI Then ' psi from kpa
             k = 0.14503825
         Else ' kpa from psi
             k = 6.8947334
@@ -1969,7 +1969,7 @@ Public Class frmConfig
 
         ' Only pressure type 0 has editable calibration rows, and only its calibration values are
         ' rescaled.
-        If frmGlobal.engineData.pressureType = 0 Then 'from psi
+        If frmGlobal.engineData.pressureType = PRESSURE_TYPE_USER Then 'from psi
             frmGlobal.engineData.pressureCalHigh = CShort(frmGlobal.engineData.pressureCalHigh * k)
             frmGlobal.engineData.pressureCalLow = CShort(frmGlobal.engineData.pressureCalLow * k)
         End If
