@@ -2360,17 +2360,17 @@ Public Class frmConfig
         j = 0
         Select Case k
             Case 0
-                j = 2
+                j = MANAGE_TUNE_COMMAND_COPY_0_1
             Case 1
-                j = 3
+                j = MANAGE_TUNE_COMMAND_COPY_0_2
             Case 2
-                j = 4
+                j = MANAGE_TUNE_COMMAND_COPY_1_0
             Case 3
-                j = 5
+                j = MANAGE_TUNE_COMMAND_COPY_1_2
             Case 4
-                j = 6
+                j = MANAGE_TUNE_COMMAND_COPY_2_0
             Case 5
-                j = 7
+                j = MANAGE_TUNE_COMMAND_COPY_2_1
             Case Else
                 MsgBox("configButtonClick: Error")
         End Select
