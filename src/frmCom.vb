@@ -385,7 +385,6 @@ Module frmCom
         Dim inputIndex As Integer
         Dim status As comStatus = comStatus.ok
         Dim sendStatus As Boolean
-        Dim ecuCommand As Byte
         If ecuOnline Then
             ' Stage read codes are 0x14, 0x16, 0x18, 0x32 and 0x34 for stages 0-4. An index
             ' outside 0-4 shows an error box and uses the stage 0 code.
@@ -586,7 +585,6 @@ Module frmCom
         Dim i As Integer
         Dim inputIndex As Integer
         writeStage = False
-        Dim ecuCommand As Byte
         If ecuOnline Then
             ' Each stage write code is its read code plus one, for example 0x14 to read stage 0
             ' and 0x15 to write it. An index outside 0-4 shows an error box and uses the stage 0
@@ -851,7 +849,6 @@ Module frmCom
 
     Public Function readRealTime2() As Boolean
         Dim i As Integer
-        Dim data(3) As Byte
         readRealTime2 = False
         If ecuOnline Then
             outputData(0) = &H20
