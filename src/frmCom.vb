@@ -823,10 +823,10 @@ Module frmCom
 
                 ' The frequency arrives in fifths, so 500 gives 100.
                 realTimeData.inputFrequency = CSng(unSignedIntConversion(inputData(36), inputData(37)) / 5)
-                data(0) = CByte(inputData(38))
-                data(1) = CByte(inputData(39))
-                data(2) = CByte(inputData(40))
-                data(3) = CByte(inputData(41))
+                data(0) = inputData(38)
+                data(1) = inputData(39)
+                data(2) = inputData(40)
+                data(3) = inputData(41)
                 ' Bytes 38-41 are copied into data(0..3) in frame order before conversion.
                 realTimeData.speedCounter = unSignedLongConversion(data)
 
