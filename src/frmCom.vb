@@ -917,14 +917,12 @@ Module frmCom
             .wheelieVolt.cal = ecuUnitsToVolts(.wheelieVolt.raw)
             Dim i As Integer
             For i = 0 To 2
-                Dim j As Integer
-                j = i
                 ' Straight-line interpolation through (voltB, valueB) and (voltA, valueA). For
                 ' example, with 0.5 V giving 0, 4.5 V giving 100 and a reading of 2.5 V, the
                 ' result is 50. If voltA equals voltB, floating-point division returns Infinity or
                 ' NaN rather than throwing.
-                .userAnalog(i).cal = engineData.user(j).valueB + (engineData.user(j).valueA - engineData.user(j).valueB) / (engineData.user(j).voltA - engineData.user(j).voltB) * (.userAnalog(i).volts - engineData.user(j).voltB)
-                .userAnalog(i).name = engineData.user(j).name
+                .userAnalog(i).cal = engineData.user(i).valueB + (engineData.user(i).valueA - engineData.user(i).valueB) / (engineData.user(i).voltA - engineData.user(i).voltB) * (.userAnalog(i).volts - engineData.user(i).voltB)
+                .userAnalog(i).name = engineData.user(i).name
             Next
         End With
     End Sub
