@@ -937,22 +937,22 @@ Module frmCom
             realTimeData.solenoidPercent(j).cal = ecuUnitsToPercent(realTimeData.solenoidPercent(j).raw)  'convert to percent
 
             ' Status bits: 0x1 output driven, 0x2 armed, 0x4 gear condition, 0x8 error.
-            If (realTimeData.solenoidStatus(j) And &H2) <> 0 Then  'arm
+            If (realTimeData.solenoidStatus(j) And ARM_BIT) <> 0 Then  'arm
                 realTimeData.solenoidArm(j).cal = 1
             Else
                 realTimeData.solenoidArm(j).cal = 0
             End If
-            If (realTimeData.solenoidStatus(j) And &H4) <> 0 Then  'gear
+            If (realTimeData.solenoidStatus(j) And FIRST_GEAR_BIT) <> 0 Then  'gear
                 realTimeData.solenoidGear(j).cal = 1
             Else
                 realTimeData.solenoidGear(j).cal = 0
             End If
-            If (realTimeData.solenoidStatus(j) And &H8) <> 0 Then  'error
+            If (realTimeData.solenoidStatus(j) And OVER_CURRENT_BIT) <> 0 Then  'error
                 realTimeData.solenoidPercent(j).errorFlag = True
             Else
                 realTimeData.solenoidPercent(j).errorFlag = False
             End If
-            If (realTimeData.solenoidStatus(j) And &H1) <> 0 Then  'drive or fire bit
+            If (realTimeData.solenoidStatus(j) And DIGITAL_OUTPUT_BIT) <> 0 Then  'drive or fire bit
                 i = 1
             Else
                 i = 0
@@ -972,22 +972,22 @@ Module frmCom
         k = 0
         realTimeData.solenoidPercent(j).cal = ecuUnitsToPercent(realTimeData.solenoidPercent(k).raw)  'convert to percent
 
-        If (realTimeData.solenoidStatus(k) And &H2) <> 0 Then  'arm
+        If (realTimeData.solenoidStatus(k) And ARM_BIT) <> 0 Then  'arm
             realTimeData.solenoidArm(j).cal = 1
         Else
             realTimeData.solenoidArm(j).cal = 0
         End If
-        If (realTimeData.solenoidStatus(k) And &H4) <> 0 Then  'gear
+        If (realTimeData.solenoidStatus(k) And FIRST_GEAR_BIT) <> 0 Then  'gear
             realTimeData.solenoidGear(j).cal = 1
         Else
             realTimeData.solenoidGear(j).cal = 0
         End If
-        If (realTimeData.solenoidStatus(k) And &H8) <> 0 Then  'error
+        If (realTimeData.solenoidStatus(k) And OVER_CURRENT_BIT) <> 0 Then  'error
             realTimeData.solenoidPercent(j).errorFlag = True
         Else
             realTimeData.solenoidPercent(j).errorFlag = False
         End If
-        If (realTimeData.solenoidStatus(k) And &H1) <> 0 Then  'drive or fire bit
+        If (realTimeData.solenoidStatus(k) And DIGITAL_OUTPUT_BIT) <> 0 Then  'drive or fire bit
             i = 1
         Else
             i = 0
