@@ -81,7 +81,7 @@ Module frmCom
         Debug.Print("HardwareRevLevel " & hardwareRevLevel)
         ' Firmware 5.11.0 is the only version accepted. Any other leaves ecuFoundFlag True but
         ' ecuOnline False, so the controller shows as found while all transfers report offline.
-        If 5 = data(3) And 11 = data(4) And 0 = data(5) Then
+        If versionMajor = data(3) And versionMinor = data(4) And versionBuild = data(5) Then
             If displayMessageFlag Then
                 frmMain.myMsgBox("Controller Found!", myMsgBoxType.Ok)
             End If
@@ -89,7 +89,7 @@ Module frmCom
             If displayMessageFlag Then
                 System.Media.SystemSounds.Asterisk.Play()
                 str = "Controller Found!" & vbCrLf & vbCrLf
-                str = str & "Incorrect Firmware Version!" & vbCrLf & vbCrLf & "Expecting V" & 5 & "." & padZeros(11, 2) & "." & padZeros(0, 2)
+                str = str & "Incorrect Firmware Version!" & vbCrLf & vbCrLf & "Expecting V" & versionMajor & "." & padZeros(versionMinor, 2) & "." & padZeros(versionBuild, 2)
                 str = str & vbCrLf & "Found: V" & data(3) & "." & padZeros(data(4), 2) & "." & padZeros(data(5), 2) & "  (on the Max5)"
                 frmMain.myMsgBox(str, myMsgBoxType.Ok)
             Else
