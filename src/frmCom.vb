@@ -1636,7 +1636,7 @@ Module frmCom
     End Function
 
     Function readTest(page As UInt16) As Integer
-        Dim retry As Boolean = False
+        Dim sendStatus As Boolean = False
         Dim err As Integer = 0
         Dim count As Integer
 
@@ -1647,10 +1647,10 @@ Module frmCom
             For i = 0 To 259
                 inputData(i) = 0
             Next
-            retry = sendReceiveEcuData(outputData, 1, inputData, 260)
-            If retry Then
-                retry = checkSync(260, inputData)
-                If retry Then
+            sendStatus = sendReceiveEcuData(outputData, 1, inputData, 260)
+            If sendStatus Then
+                sendStatus = checkSync(260, inputData)
+                If sendStatus Then
 
                     count = 0
                     ' Bytes 2-257 are expected to count 0-255. Returns the number of mismatches,
