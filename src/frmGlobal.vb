@@ -1288,15 +1288,15 @@ Module frmGlobal
   End Function
 
   Public Function SignedIntConversion(ByVal highByte As Byte, ByVal lowByte As Byte) As Short
-    Dim tmpShort As Single
+    Dim tmpSingle As Single
     Dim tmp As Short
 
     'convert data to signed int
-    tmpShort = highByte * 256 + lowByte
-    If tmpShort > 32767 Then
-      tmp = CShort(tmpShort - 65536)
+    tmpSingle = highByte * 256 + lowByte
+    If tmpSingle > 32767 Then
+      tmp = CShort(tmpSingle - 65536)
     Else
-      tmp = CShort(tmpShort)
+      tmp = CShort(tmpSingle)
     End If
     SignedIntConversion = tmp
   End Function
