@@ -1526,9 +1526,9 @@ Module frmGlobal
     Dim i As Integer
     ' UTF-8, so a character outside ASCII becomes several bytes and the array can be longer than
     ' the string. An empty string gives an empty array, and the loop below is skipped.
-    Dim ascii As System.Text.UTF8Encoding = New System.Text.UTF8Encoding()
+    Dim utf8 As System.Text.UTF8Encoding = New System.Text.UTF8Encoding()
 
-    data = ascii.GetBytes(tmpStr)
+    data = utf8.GetBytes(tmpStr)
     'strip out any commas that maybe present in the string
     For i = 0 To UBound(data)
       ' Byte 44 is a comma and 32 a space, so the result never contains a comma byte.
