@@ -646,9 +646,9 @@ Module frmGlobal
     engineData.dataAcqSaveList(1) = 0
     engineData.dataAcqSaveList(2) = 0
     engineData.dataAcqSaveList(3) = 0
-    engineData.dataAcqStartType = 0
+    engineData.dataAcqStartType = DATA_ACQ_START_RPM
     engineData.dataAcqStartValue = 1000
-    engineData.dataAcqLogicType = 0
+    engineData.dataAcqLogicType = DATA_ACQ_LOGIC_GREATER
 
     'real time data
     ReDim realTimeData.solenoidPercent(AFR_STAGE_INDEX)
