@@ -734,7 +734,7 @@ Module frmCom
                 realTimeData.solenoidTime(3) = unSignedIntConversion(inputData(i + 4), inputData(i + 5)) / 100
                 realTimeData.solenoidValue(3) = SignedIntConversion(inputData(i + 6), inputData(i + 7))
 
-                realTimeData.heaterOverCurrentCounter = CShort(inputData(34))
+                realTimeData.heaterOverCurrentCounter = inputData(34)
                 ' updateDigital runs only when the heater state changes.
                 If inputData(35) <> realTimeData.heaterState Then
                     realTimeData.heaterState = inputData(35)
@@ -742,10 +742,10 @@ Module frmCom
                         frmData.updateDigital()
                     End If
                 End If
-                realTimeData.heaterOverCurrentFlag = CShort(inputData(36))
-                realTimeData.systemLockOut = CShort(inputData(39))
+                realTimeData.heaterOverCurrentFlag = inputData(36)
+                realTimeData.systemLockOut = inputData(39)
 
-                realTimeData.dataAcqEvent = CShort(inputData(40))
+                realTimeData.dataAcqEvent = inputData(40)
 
                 realTimeData.waterMethPercent.raw = SignedIntConversion(inputData(41), inputData(42))
                 realTimeData.dataAcqPage = unSignedIntConversion(inputData(44), inputData(45))
@@ -881,10 +881,10 @@ Module frmCom
                 realTimeData.currentMax(2) = SignedIntConversion(inputData(i + 36), inputData(i + 37))
                 realTimeData.currentMax(3) = SignedIntConversion(inputData(i + 38), inputData(i + 39))
 
-                realTimeData.isrCount(0) = CShort(inputData(i + 40))
-                realTimeData.isrCount(1) = CShort(inputData(i + 41))
-                realTimeData.isrCount(2) = CShort(inputData(i + 42))
-                realTimeData.isrCount(3) = CShort(inputData(i + 43))
+                realTimeData.isrCount(0) = inputData(i + 40)
+                realTimeData.isrCount(1) = inputData(i + 41)
+                realTimeData.isrCount(2) = inputData(i + 42)
+                realTimeData.isrCount(3) = inputData(i + 43)
 
             End If
         End If
