@@ -477,10 +477,8 @@ Public Class frmDataAcqSetup
     End Sub
     '
     Public Sub loadTheDataFromAFile(ByVal fileName As String)
-        Dim X(10) As Byte
         Dim n As Integer
         Dim i As Integer
-        Dim XXX As Boolean
         '
         'open the file
         Using br As New BinaryReader(File.Open(fileName, FileMode.Open))
@@ -499,7 +497,6 @@ Public Class frmDataAcqSetup
             For ii As Integer = 0 To UBound(frmGlobal.dataAcqData.y)
                 ReDim frmGlobal.dataAcqData.y(ii).data(frmGlobal.dataAcqData.nMax)
             Next
-            XXX = False
 
             For i = 0 To frmGlobal.dataAcqData.nMax
                 frmGlobal.dataAcqData.time(i) = br.ReadSingle
@@ -922,7 +919,6 @@ Public Class frmDataAcqSetup
         ' Cancel or an empty name returns an empty string.
         If SaveFileDialog1.ShowDialog(Me) = DialogResult.OK Then
             If SaveFileDialog1.FileName <> "" Then
-                Dim getFileNameCancelFlag As Boolean = False
                 Return SaveFileDialog1.FileName
             Else
                 Return ""
@@ -1411,7 +1407,6 @@ Public Class frmDataAcqSetup
 
     Private Function getSelectedFileFromPC(ByRef fileName As String, _
                                            ByRef baseFileName As String) As Boolean
-        Dim myDir As String
         Dim success As Boolean = False
         'show plot on screen for file in PC's drive
         'fileName WILL NOT include the date string on the end
@@ -1423,7 +1418,6 @@ Public Class frmDataAcqSetup
                         .myMsgBox("Please Select a Run!", myMsgBoxType.Ok)
                     End With
                 Case 1
-                    myDir = dataDirectory
                     baseFileName = .SelectedItems(0).Text
                     ' PC list rows hold names without the extension, so .nxData is added back.
                     fileName = dataDirectory & baseFileName & ".nxData"
@@ -1445,7 +1439,6 @@ Public Class frmDataAcqSetup
         Dim dummy As String
 
         Dim success As Boolean = False
-        Dim myDirectory As String
         Dim fileName As String
         '
         'delete the selected files from the PC data directory
@@ -1455,7 +1448,6 @@ Public Class frmDataAcqSetup
                 Case 0
                     frmMain.myMsgBox("Please Select a File!", myMsgBoxType.Ok)
                 Case Else
-                    myDirectory = dataDirectory
                     For ii As Int32 = 0 To .SelectedItems.Count - 1
                         dummy = .SelectedItems(ii).Text
                         fileName = dataDirectory & dummy & ".nxData"
@@ -1479,9 +1471,7 @@ Public Class frmDataAcqSetup
         'FileName = the full file name of the data file
         Dim myFatalError As Boolean
         Dim nextPageFlag As Boolean
-        Dim count As Integer
         Dim sfmPage As UInt16
-        Dim sampleRate As Single = 100
         ' 21 two-byte words give the 42-byte sample record that DecodePage steps through and
         ' decodeData unpacks.
         frmGlobal.dataAcquisitionListCount = 21
@@ -1537,7 +1527,6 @@ Public Class frmDataAcqSetup
                 frmMain.myTimer.Enabled = False
                 frmMain.Cursor = Cursors.WaitCursor
                 myFatalError = False
-                count = 0
                 label3.Visible = True
                 System.Windows.Forms.Application.DoEvents()
                 '
@@ -1581,7 +1570,6 @@ Public Class frmDataAcqSetup
             '
             'OK, the file has been whritten to disk, read it back in and put the headers
             'in the proper place
-            Dim fileLength As Integer = frmGlobal.dataAcqData.nMax - 128
             Dim myStartFlag As Boolean = False
             'look for sub action 170/85 in 1st 256 data points or so
             ' we should alwys find it b/c our file is only 2 header line long.
@@ -1786,7 +1774,6 @@ Public Class frmDataAcqSetup
     Private Sub fixDirectory(ByRef dirName As String)
         Dim char1 As Char
         dirName = Trim(dirName)
-        Dim test As String = dirName
         Dim length As Integer = dirName.Length
         ' GetChar counts from 1, so length selects the last character; an empty name raises an
         ' exception.
