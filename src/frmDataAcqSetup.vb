@@ -235,7 +235,7 @@ Public Class frmDataAcqSetup
         infoText.Text = myString
         '
         'this will control the GET button
-        Dim xx As Boolean = False
+        Dim buttonsEnabled As Boolean = False
         ' GET and ERASE are enabled only for events 2 and 6 and disabled for every other code,
         ' including unlisted ones.
         Select Case realTimeData.dataAcqEvent
@@ -247,7 +247,7 @@ Public Class frmDataAcqSetup
             Case 10 'DATA_ACQ_EVENT_COMPLETE
             Case 1 'DATA_ACQ_EVENT_IN_PROGRESS
             Case 2 'DATA_ACQ_EVENT_PAGE_COMPLETE
-                xx = True
+                buttonsEnabled = True
                 If stateFlag = 1 Then
                     stateFlag = 0
                     getDirectory()
@@ -255,14 +255,14 @@ Public Class frmDataAcqSetup
             Case 4 'DATA_ACQ_EVENT_STOPPED
             Case 5 'DATA_ACQ_EVENT_STARTED
             Case 6 'DATA_ACQ_EVENT_WAITING_FOR_PAGE_COMPLETE
-                xx = True
+                buttonsEnabled = True
             Case 7 'DATA_ACQ_EVENT_WAITING_FOR_11_PAGE_COMPLETE
             Case 8 'DATA_ACQ_EVENT_WRITING
             Case 9 'DATA_ACQ_EVENT_ERASING
         End Select
         '
-        myButton(BUTTON_INDEX_GET).Enabled = xx
-        myButton(BUTTON_INDEX_ERASE).Enabled = xx
+        myButton(BUTTON_INDEX_GET).Enabled = buttonsEnabled
+        myButton(BUTTON_INDEX_ERASE).Enabled = buttonsEnabled
     End Sub
     '
     Public Sub loadData()
@@ -445,13 +445,13 @@ Public Class frmDataAcqSetup
         Dim ButtonIndex As Integer = CType(CType(sender, Button).Tag, Integer)
         FileName = ""
         baseFileName = ""
-        Dim xx As Boolean = False
+        Dim fileFound As Boolean = False
         Select Case ButtonIndex
             Case BUTTON_INDEX_SELECT
                 Call getDirectory()
             Case BUTTON_INDEX_GET
-                xx = getSelectedFileFromEcu(FileName, baseFileName)
-                If xx = True Then
+                fileFound = getSelectedFileFromEcu(FileName, baseFileName)
+                If fileFound = True Then
                     Call loadTheDataFromAFile(FileName)
                     frmPlot.SetupWindow(baseFileName)
                 End If
@@ -472,7 +472,7 @@ Public Class frmDataAcqSetup
                 ' The PC list is rebuilt after deleting so removed files disappear.
                 Call createOldDirectory()
             Case BUTTON_INDEX_VIEW
-                xx = getSelectedFileFromPC(FileName, baseFileName)
+                fileFound = getSelectedFileFromPC(FileName, baseFileName)
         End Select
     End Sub
     '
@@ -1098,18 +1098,18 @@ Public Class frmDataAcqSetup
     End Function
     '
     Private Function fixNumber(ByVal data As Integer) As String
-        Dim dummy As String = ""
+        Dim paddedNumber As String = ""
         ' Pads to three digits: 7 gives 007, 42 gives 042, and 123 stays 123.
         If data < 10 Then
-            dummy = "00" & data.ToString("F0")
+            paddedNumber = "00" & data.ToString("F0")
         Else
             If data < 100 Then
-                dummy = "0" & data.ToString("F0")
+                paddedNumber = "0" & data.ToString("F0")
             Else
-                dummy = data.ToString("F0")
+                paddedNumber = data.ToString("F0")
             End If
         End If
-        Return dummy
+        Return paddedNumber
     End Function
     '
     Private Function DecodePage(ByVal headerFlag As Boolean, _
@@ -1180,22 +1180,22 @@ Public Class frmDataAcqSetup
         Dim directoryCount As Integer
         Dim myFactor As Single
         Dim myPage As Single
-        Dim xx As Boolean
+        Dim readOk As Boolean
         If ecuOnline = True Then
             '
             'read the data Acquisition directory information
             'myEcuMiscData.startPage, myEcuMiscData.endPage, myEcuMiscData.dataFilesPresent..
             'These are written the ECU from 0 to DATA_ACQ_MAX_DIRECTORY_SIZE, but
             'the files start with 1 and end with the last file = myEcuMiscData.dataFilesPresent
-            'xx may be false if ECU turned off and we are online
-            xx = readDataAcqDirectory()
-            If xx = True Then
+            'readOk may be false if ECU turned off and we are online
+            readOk = readDataAcqDirectory()
+            If readOk = True Then
                 '
                 'get a list of files from the ECU
-                xx = readDataAcqFileList()
+                readOk = readDataAcqFileList()
                 'readDataAcqFileList could be False
                 '    is the ECU is turned off and we are online
-                If xx = True Then
+                If readOk = True Then
                     'get realtime information so plot will have all the data
                     readRealTime()
                     '
@@ -1436,7 +1436,7 @@ Public Class frmDataAcqSetup
     End Function
     '
     Private Function deleteSelectedFile()
-        Dim dummy As String
+        Dim selectedName As String
 
         Dim success As Boolean = False
         Dim fileName As String
@@ -1449,8 +1449,8 @@ Public Class frmDataAcqSetup
                     frmMain.myMsgBox("Please Select a File!", myMsgBoxType.Ok)
                 Case Else
                     For ii As Int32 = 0 To .SelectedItems.Count - 1
-                        dummy = .SelectedItems(ii).Text
-                        fileName = dataDirectory & dummy & ".nxData"
+                        selectedName = .SelectedItems(ii).Text
+                        fileName = dataDirectory & selectedName & ".nxData"
                         ' A missing file raises an exception and the remaining selections are not
                         ' deleted.
                         My.Computer.FileSystem.DeleteFile(fileName)
