@@ -96,7 +96,7 @@ Public Class frmDataAcqSetup
         InitializeComponent()
         ' Add any initialization after the InitializeComponent() call.
         Me.Text = "Data Acquisition"
-        windowNumber = 11 'frmGlobal.WINDOW_NUMBER_DATA_ACQ_SETUP
+        windowNumber = frmDataAcqSetupWindowNumber 'frmGlobal.WINDOW_NUMBER_DATA_ACQ_SETUP
         Me.DoubleBuffered = True
         directoryForCsv = ""
         dataAcquisitionSfmDevice = 0
@@ -121,7 +121,7 @@ Public Class frmDataAcqSetup
 
     Private Sub frmActivated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' 11 is the same number the constructor sets as windowNumber.
-        frmGlobal.windowWithFocus = 11 'WINDOW_NUMBER_DATA_ACQ_SETUP
+        frmGlobal.windowWithFocus = frmDataAcqSetupWindowNumber 'WINDOW_NUMBER_DATA_ACQ_SETUP
     End Sub
     Private Sub frmDeactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
         frmGlobal.windowWithFocus = 0
@@ -941,7 +941,7 @@ Public Class frmDataAcqSetup
         ' mult_term and offset_term end up as the text box maximum and minimum. The defaults give
         ' 0 to 5 with no decimals when the start type is unknown.
         Select Case engineData.dataAcqStartType
-            Case 3 'DATA_ACQ_START_TYPE_DIGITAL
+            Case DATA_ACQ_START_INPUT2 'DATA_ACQ_START_TYPE_DIGITAL
                 mult_term = 1
                 formatString = "F0"
                 ' Any positive digital value is normalised to 1 in engineData. This is not sent to
@@ -952,23 +952,23 @@ Public Class frmDataAcqSetup
                     engineData.dataAcqStartValue = 0 'DATA_START_LOW
                 End If
                 displayValue = engineData.dataAcqStartValue
-            Case 2 'DATA_ACQ_START_TYPE_MAP
+            Case DATA_ACQ_START_MAP 'DATA_ACQ_START_TYPE_MAP
                 Select Case engineData.mapUnitsType
-                    Case 0 'EDIT_MAP_UNITS_InHG 'PSI
+                    Case PRESSURE_UNITS_PSI 'EDIT_MAP_UNITS_InHG 'PSI
                         mult_term = 300
                         offset_term = 0
                         formatString = "F1"
-                    Case 1 'EDIT_MAP_UNITS_KPA
+                    Case PRESSURE_UNITS_KPA 'EDIT_MAP_UNITS_KPA
                         mult_term = 3000
                         offset_term = 0
                         formatString = "F0"
                 End Select
                 displayValue = ecuUnitsToPressure(engineData.dataAcqStartValue, 0, engineData.mapUnitsType, False)
-            Case 1 'DATA_ACQ_START_TYPE_TPS
+            Case DATA_ACQ_START_TPS 'DATA_ACQ_START_TYPE_TPS
                 mult_term = 100
                 formatString = "F1"
                 displayValue = ecuUnitsToPercent(engineData.dataAcqStartValue)
-            Case 0 'DATA_ACQ_START_TYPE_RPM
+            Case DATA_ACQ_START_RPM 'DATA_ACQ_START_TYPE_RPM
                 mult_term = 20000
                 formatString = "F0"
                 displayValue = engineData.dataAcqStartValue
@@ -991,17 +991,17 @@ Public Class frmDataAcqSetup
         Select Case engineData.dataAcqStartType
             ' Default trigger values used when the start type changes; MAP uses 1500 raw units for
             ' either unit type.
-            Case 3 'DATA_ACQ_START_TYPE_DIGITAL
+            Case DATA_ACQ_START_INPUT2 'DATA_ACQ_START_TYPE_DIGITAL
                 engineData.dataAcqStartValue = 1
-            Case 2 'DATA_ACQ_START_TYPE_MAP
-                If engineData.mapUnitsType = 0 Then 'EDIT_MAP_UNITS_InHG
+            Case DATA_ACQ_START_MAP 'DATA_ACQ_START_TYPE_MAP
+                If engineData.mapUnitsType = PRESSURE_UNITS_PSI Then 'EDIT_MAP_UNITS_InHG
                     engineData.dataAcqStartValue = 1500
                 Else
                     engineData.dataAcqStartValue = 1500
                 End If
-            Case 1 'DATA_ACQ_START_TYPE_TPS
+            Case DATA_ACQ_START_TPS 'DATA_ACQ_START_TYPE_TPS
                 engineData.dataAcqStartValue = 800
-            Case 0 'DATA_ACQ_START_TYPE_RPM
+            Case DATA_ACQ_START_RPM 'DATA_ACQ_START_TYPE_RPM
                 engineData.dataAcqStartValue = 2000
         End Select
     End Sub
@@ -1056,21 +1056,21 @@ Public Class frmDataAcqSetup
         ' An unknown start type encodes as 0.
         myValue = 0
         Select Case engineData.dataAcqStartType
-            Case 3 'DATA_ACQ_START_TYPE_DIGITAL
+            Case DATA_ACQ_START_INPUT2 'DATA_ACQ_START_TYPE_DIGITAL
                 ' 0.5 and above count as high.
                 If x >= 0.5 Then  '0.002 v
                     myValue = 1 'DATA_START_HIGH
                 Else
                     myValue = 0 'DATA_START_LOW
                 End If
-            Case 2 'DATA_ACQ_START_TYPE_MAP
+            Case DATA_ACQ_START_MAP 'DATA_ACQ_START_TYPE_MAP
                 myValue = pressureToEcuUnits(x, _
                                              engineData.mapType, _
                                              engineData.mapUnitsType, _
                                              False)
-            Case 1 'DATA_ACQ_START_TYPE_TPS
+            Case DATA_ACQ_START_TPS 'DATA_ACQ_START_TYPE_TPS
                 myValue = percentToEcuUnits(x)
-            Case 0 'DATA_ACQ_START_TYPE_RPM
+            Case DATA_ACQ_START_RPM 'DATA_ACQ_START_TYPE_RPM
                 ' CShort rounds to the nearest whole number with ties to even: 2500.5 becomes 2500
                 ' and 2501.5 becomes 2502. Values outside -32768 to 32767 raise an overflow
                 ' exception.
