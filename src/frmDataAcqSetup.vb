@@ -749,7 +749,7 @@ Public Class frmDataAcqSetup
         Dim deltaTime As Single
         Dim myString As String
         ' Bytes 0 and 1 are a big-endian 16-bit timer count; bytes 1 and 44 read as 300.
-        myData = x(0) * CInt(256) + x(1) 'first 2 header bytes
+        myData = x(0) * 256 + x(1) 'first 2 header bytes
         If initTimeFlag = True Then
             dataAcquisitionTime = 0
             dataAcquisitionTcnt = myData
