@@ -64,7 +64,7 @@ Public Class frmData
         Me.DoubleBuffered = True
         SetStyle(ControlStyles.DoubleBuffer Or ControlStyles.AllPaintingInWmPaint, True)
         Me.Text = "Data"
-        windowNumber = 7
+        windowNumber = frmGlobal.frmDataWindowNumber
 
         'This Form
         Me.MaximizeBox = False
@@ -187,7 +187,7 @@ Public Class frmData
                 frmGlobal.realTimeData.solenoidGear(i).enable = True
                 ' armType 0 leaves the arm cell blank and firstGearEnable 0 leaves the gear cell
                 ' blank; both cells still take a slot.
-                If (frmGlobal.engineData.stage(i, frmGlobal.engineData.tuneIndex).armType = 0) Then
+                If (frmGlobal.engineData.stage(i, frmGlobal.engineData.tuneIndex).armType = frmGlobal.ARM_TYPE_NOTHING) Then
                     frmGlobal.realTimeData.solenoidArm(i).skipFlag = True
                 Else
                     frmGlobal.realTimeData.solenoidArm(i).skipFlag = False
@@ -429,7 +429,7 @@ Public Class frmData
         ' Clearing enable here, after setupForm has counted these items, removes the index 1
         ' outputs from the grid entirely. The grid may then have spare blank cells but never too
         ' few. setupForm sets them enabled again, so this must run on every update.
-        If (frmGlobal.engineData.controllerType = 1) Then
+        If (frmGlobal.engineData.controllerType = frmGlobal.CONTROLLER_TYPE_SINGLE) Then
             frmGlobal.realTimeData.solenoidArm(1).skipFlag = True
             frmGlobal.realTimeData.solenoidArm(1).enable = False
             frmGlobal.realTimeData.solenoidPercent(1).skipFlag = True
@@ -494,12 +494,12 @@ Public Class frmData
             myLabel(0).Visible = True
             If (frmGlobal.engineData.stage(0, frmGlobal.engineData.tuneIndex).enable > 0) Then
                 myLabel(0).Text = "Output #1 Retard "
-                If (frmGlobal.engineData.stage(0, frmGlobal.engineData.tuneIndex).rampType = 1) Then
+                If (frmGlobal.engineData.stage(0, frmGlobal.engineData.tuneIndex).rampType = frmGlobal.RAMP_TYPE_TIME) Then
                     myLabel(0).Text &= " (Time " & frmGlobal.realTimeData.solenoidTime(0).ToString("F2") & " sec)"
                 End If
             Else
                 myLabel(0).Text = "AFR Control Retard "
-                If (frmGlobal.engineData.stage(4, frmGlobal.engineData.tuneIndex).rampType = 1) Then
+                If (frmGlobal.engineData.stage(4, frmGlobal.engineData.tuneIndex).rampType = frmGlobal.RAMP_TYPE_TIME) Then
                     myLabel(0).Text &= " (Time " & frmGlobal.realTimeData.solenoidTime(4).ToString("F2") & " sec)"
                 End If
             End If
@@ -512,14 +512,14 @@ Public Class frmData
         '* ALS 2 *
         '*********
         If (frmGlobal.engineData.stage(1, frmGlobal.engineData.tuneIndex).enable > 0) Then
-            If (frmGlobal.engineData.controllerType = 1) Then    'arm can't go off on diode boards
+            If (frmGlobal.engineData.controllerType = frmGlobal.CONTROLLER_TYPE_SINGLE) Then    'arm can't go off on diode boards
                 myLabel(1).Visible = False
                 myLabel(1).Text = ""
             Else
                 myLabel(1).Visible = True
             End If
             myLabel(1).Text = "Output #2 Retard "
-            If (frmGlobal.engineData.stage(1, frmGlobal.engineData.tuneIndex).rampType = 1) Then
+            If (frmGlobal.engineData.stage(1, frmGlobal.engineData.tuneIndex).rampType = frmGlobal.RAMP_TYPE_TIME) Then
                 myLabel(1).Text &= " (Time " & frmGlobal.realTimeData.solenoidTime(1).ToString("F2") & " sec)"
             End If
         Else
@@ -657,7 +657,7 @@ Public Class frmData
 #Region "Save/Restore Window"
     Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Activated
         ' 7 matches windowNumber.
-        frmGlobal.windowWithFocus = 7
+        frmGlobal.windowWithFocus = frmGlobal.frmDataWindowNumber
     End Sub
 
     Private Sub frmStage_Deactivate(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Deactivate
