@@ -466,7 +466,7 @@ Public Class frmData
         ' Set before the value pass so the index 4 cell shows the percentages of the index 0 and 1
         ' outputs, e.g. cal 12.5 and 3 gives "12.5%  (3.0%)". offString is shown when its own cal
         ' is not above zero.
-        frmGlobal.realTimeData.solenoidPercent(4).onString = CStr(frmGlobal.realTimeData.solenoidPercent(0).cal.ToString("F1") & "%  (" & frmGlobal.realTimeData.solenoidPercent(1).cal.ToString("F1") & "%)")
+        frmGlobal.realTimeData.solenoidPercent(4).onString = frmGlobal.realTimeData.solenoidPercent(0).cal.ToString("F1") & "%  (" & frmGlobal.realTimeData.solenoidPercent(1).cal.ToString("F1") & "%)"
         frmGlobal.realTimeData.solenoidPercent(4).offString = "0.0% (0.0%)"
 
         For i As Integer = 0 To UBound(frmGlobal.realTimeData.solenoidPercent)
