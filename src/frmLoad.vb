@@ -214,7 +214,6 @@ Public Class frmLoad
         Dim txlength As UInt16, myflag As Boolean, byte3Name As Integer
         Dim fcnt As Byte, eof As Boolean, newlength As Integer
         Dim myBufferIncoming(10) As Byte, tmpError As Integer
-        Dim myByte(0) As Byte
         Dim checkBinaryFileFlag As Boolean
 
         ' frmMain's timer is stopped before any USB traffic, and this method never turns it back
@@ -395,13 +394,12 @@ Public Class frmLoad
         Dim myBuffer(100) As Byte, directAddress As Integer
         Dim addr, Length As Integer
         Dim byte3Name As Integer
-        Dim fcnt As Byte, eof As Boolean, newlength As Integer
-        Dim myBufferIncoming(10) As Byte, tmpError As Integer
-        Dim myByte(0) As Byte
+        Dim eof As Boolean, newlength As Integer
+        Dim tmpError As Integer
         Dim checkBinaryFileFlag As Boolean, infoTxt As String
 
         ecuOnline = False
-        fcnt = 0 : tmpError = 0
+        tmpError = 0
 
         Dim fname As String = firmwareUpdateFileName
         updateInfoText("ReadBinaryFile")
