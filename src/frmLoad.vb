@@ -357,7 +357,7 @@ Public Class frmLoad
                             updateInfoText("Write Flash: No Response")
                             eof = True
                         ElseIf myBufferIncoming(0) <> &H80 Then
-                            updateInfoText("Write Flash: Error " & Hex(myBufferIncoming(0).ToString))
+                            updateInfoText("Write Flash: Error " & Hex(myBufferIncoming(0)))
                             eof = True : tmpError = 0
                         End If
                     Else
