@@ -343,8 +343,6 @@ Module usb
                 If MyHid.Capabilities.InputReportByteLength > 0 Then
                     ReDim inputReportBuffer(MyHid.Capabilities.InputReportByteLength - 1)
 
-                    Dim ar As IAsyncResult = Nothing
-
                     '	**************************************************************************************************
                     '	Read an Input report from the device using Async call to GetInputReportData
                     '	**************************************************************************************************
