@@ -76,7 +76,6 @@ Public Class frmDataAcqSetup
 
     Dim initTimeFlag As Boolean
     Dim timeForNextFileFlag As Boolean
-    Dim dataAcquisitionSfmDevice As Byte
     Dim myValidDataFlag As Boolean
     Dim myCurrentPage As Integer
     Dim headerData As Byte
@@ -84,7 +83,6 @@ Public Class frmDataAcqSetup
     Dim pcDirList As ListView
     Dim pcDirLocation As String
     Dim infoText As TextBox
-    Dim infoTextCounter As Integer
     Dim stateFlag As Byte
 
     Private currentDirectoryFrame As MyFrameBox
@@ -99,8 +97,6 @@ Public Class frmDataAcqSetup
         windowNumber = frmDataAcqSetupWindowNumber 'frmGlobal.WINDOW_NUMBER_DATA_ACQ_SETUP
         Me.DoubleBuffered = True
         directoryForCsv = ""
-        dataAcquisitionSfmDevice = 0
-        infoTextCounter = 0
         ' Buffer for the header bytes decodeData collects; an upper bound of 500 holds 250 pairs.
         ' loadTheDataFromAFile later resizes it to the sample count.
         frmGlobal.dataAcqData.header = New Byte(500) {}
