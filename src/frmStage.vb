@@ -241,8 +241,7 @@ Public Class frmStage
     ''' four ramp boxes; 4 to 7 sit to their right as unit labels.
     ''' </summary>
     Private Sub setupForm()
-        Dim j, k, m, x, y As Integer
-        Dim z As Integer
+        Dim j, k As Integer
 
 
         armFrame.Text = "Input #2 will"
@@ -475,7 +474,7 @@ Public Class frmStage
     ''' initGraphData because ScalePlot calls moveForm, which does nothing while setupFlag is True.
     ''' </summary>
     Public Sub loadData()
-        Dim k, j, m As Integer
+        Dim k, m As Integer
 
         setupFlag = True
 
@@ -585,7 +584,6 @@ Public Class frmStage
     End Sub
 
     Private Sub setupLables()
-        Dim unitsText As String
 
         Select Case frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).rampType
             Case 3 'Pressure
@@ -601,7 +599,6 @@ Public Class frmStage
                         rampStep = 1
 
                     Case Else
-                        unitsText = "unknown"
                 End Select
                 rampName = "Pressure "
                 rampMax = 3000
@@ -630,7 +627,6 @@ Public Class frmStage
                         rampUnits = "KPH"
 
                     Case Else
-                        unitsText = "unknown"
                 End Select
 
                 rampFormat = "F1"
@@ -685,10 +681,9 @@ Public Class frmStage
     End Sub
 
     Private Sub moveForm()
-        Dim x As Integer
         Dim y As Single
         Dim offset1, offset2 As Single
-        Dim k, j As Integer
+        Dim k As Integer
 
 
         offset1 = 20
