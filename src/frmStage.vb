@@ -110,25 +110,25 @@ Public Class frmStage
         myIndex = typeFlag
         Select Case myIndex
             Case 0
-                windowNumber = 1
+                windowNumber = frmStageOneWindowNumber
                 Me.Text = "Output 1: Setup"
                 afrFlag = False
             Case 1
-                windowNumber = 2
+                windowNumber = frmStageTwoWindowNumber
                 Me.Text = "Output 2: Setup"
                 afrFlag = False
             Case 2
-                windowNumber = 3
+                windowNumber = frmStageThreeWindowNumber
                 Me.Text = "Output 3: Setup"
                 afrFlag = False
                 digitalOutputFrame.Visible = False
             Case 3
-                windowNumber = 4
+                windowNumber = frmStageFourWindowNumber
                 Me.Text = "Output 4: Setup"
                 afrFlag = False
                 digitalOutputFrame.Visible = False
             Case 4
-                windowNumber = 5
+                windowNumber = frmStageAfrWindowNumber
                 Me.Text = "AFR Control (Closed Loop): Setup"
                 afrFlag = True
             Case Else
@@ -170,15 +170,15 @@ Public Class frmStage
     Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         Select Case myIndex
             Case 0
-                frmGlobal.windowWithFocus = 1
+                frmGlobal.windowWithFocus = frmStageOneWindowNumber
             Case 1
-                frmGlobal.windowWithFocus = 2
+                frmGlobal.windowWithFocus = frmStageTwoWindowNumber
             Case 2
-                frmGlobal.windowWithFocus = 3
+                frmGlobal.windowWithFocus = frmStageThreeWindowNumber
             Case 3
-                frmGlobal.windowWithFocus = 4
+                frmGlobal.windowWithFocus = frmStageFourWindowNumber
             Case 4
-                frmGlobal.windowWithFocus = 5
+                frmGlobal.windowWithFocus = frmStageAfrWindowNumber
         End Select
     End Sub
 
@@ -214,15 +214,15 @@ Public Class frmStage
             Me.Top = frmGlobal.saveWindow(windowNumber).top
             Me.Left = frmGlobal.saveWindow(windowNumber).left
             Select Case windowNumber
-                Case 1
+                Case frmStageOneWindowNumber
                     Me.ClientSize = New System.Drawing.Point(590, 535)
-                Case 2
+                Case frmStageTwoWindowNumber
                     Me.ClientSize = New System.Drawing.Point(590, 535)
-                Case 3
+                Case frmStageThreeWindowNumber
                     Me.ClientSize = New System.Drawing.Point(590, 535)
-                Case 4
+                Case frmStageFourWindowNumber
                     Me.ClientSize = New System.Drawing.Point(590, 535)
-                Case 5
+                Case frmStageAfrWindowNumber
                     Me.ClientSize = New System.Drawing.Point(800, 535)
             End Select
         End If
