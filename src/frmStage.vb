@@ -368,7 +368,7 @@ Public Class frmStage
         If afrFlag Then
 
             'afr
-            If frmGlobal.engineData.lambdaUnitsType = 0 Then
+            If frmGlobal.engineData.lambdaUnitsType = DISPLAY_LAMBDA Then
                 closedLooplabel.Text = "Lambda Setpoint"
             Else
                 closedLooplabel.Text = "AFR Setpoint"
@@ -586,14 +586,14 @@ Public Class frmStage
     Private Sub setupLables()
 
         Select Case frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).rampType
-            Case 3 'Pressure
+            Case RAMP_TYPE_MAP 'Pressure
                 Select Case frmGlobal.engineData.mapUnitsType
-                    Case 1 'kPa
+                    Case PRESSURE_UNITS_KPA 'kPa
                         rampUnits = "kPa"
                         rampFormat = "F1"
                         rampStep = 10
 
-                    Case 0 'psi
+                    Case PRESSURE_UNITS_PSI 'psi
                         rampUnits = "psi"
                         rampFormat = "F2"
                         rampStep = 1
@@ -607,7 +607,7 @@ Public Class frmStage
                 rampLabel(3).Text = "Final Pressure"
 
 
-            Case 0 'RPM
+            Case RAMP_TYPE_RPM 'RPM
                 'Current rpm data
                 rampUnits = ""
                 rampFormat = "F0"
@@ -618,12 +618,12 @@ Public Class frmStage
                 rampLabel(2).Text = "Start RPM"
                 rampLabel(3).Text = "Final RPM"
 
-            Case 4 'Speed
+            Case RAMP_TYPE_SPEED 'Speed
                 Select Case frmGlobal.engineData.speedUnits
-                    Case 0
+                    Case DISPLAY_MPH
                         rampUnits = "MPH"
 
-                    Case 1
+                    Case DISPLAY_KPH
                         rampUnits = "KPH"
 
                     Case Else
@@ -636,7 +636,7 @@ Public Class frmStage
                 rampStep = 1
                 rampLabel(2).Text = "Start Speed"
                 rampLabel(3).Text = "Final Speed"
-            Case 1 'Time
+            Case RAMP_TYPE_TIME 'Time
                 'Current Time data
                 rampFormat = "F2"
                 rampUnits = "(sec)"
@@ -647,7 +647,7 @@ Public Class frmStage
                 rampLabel(2).Text = "Start Time"
                 rampLabel(3).Text = "Final Time"
 
-            Case 2 'TPS
+            Case RAMP_TYPE_TPS 'TPS
                 'Current tps data
                 rampFormat = "F1"
                 rampUnits = "(%)"
@@ -924,17 +924,17 @@ Public Class frmStage
 
         Dim str As String = ""
         Select Case frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).rampType
-            Case 3 'Pressure
+            Case RAMP_TYPE_MAP 'Pressure
                 If frmGlobal.engineData.mapEnable = 0 Then str = "Pressure must be defined for this output to work!"
-            Case 0 'RPM
+            Case RAMP_TYPE_RPM 'RPM
                 If frmGlobal.engineData.rpmEnable = 0 Then str = "RPM must be defined for this output to work!"
-            Case 4 'Speed
+            Case RAMP_TYPE_SPEED 'Speed
                 If frmGlobal.engineData.speedEnable = 0 Then str = "Speed must be defined for this output to work!"
             ' Time ramps report TPS as the missing input, matching the TPS condition shown beside
             ' the ramp-time option.
-            Case 1 'Time
+            Case RAMP_TYPE_TIME 'Time
                 If frmGlobal.engineData.tpsEnable = 0 Then str = "TPS must be defined for this output to work!"
-            Case 2 'TPS
+            Case RAMP_TYPE_TPS 'TPS
                 If frmGlobal.engineData.tpsEnable = 0 Then str = "TPS must be defined for this output to work!"
         End Select
 
@@ -1284,7 +1284,7 @@ Public Class frmStage
         End If
 
         ' The ramp-time option applies only to ramp type 1 (Time).
-        If frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).rampType = 1 Then
+        If frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).rampType = RAMP_TYPE_TIME Then
             rampTimeCombo.Visible = True
             rampTimelabel.Visible = True
         Else
@@ -1445,16 +1445,16 @@ Public Class frmStage
 
     Private Function rampToEcuUnits(ByVal data As Single) As Short
         Select Case frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).rampType
-            Case 3 'Pressure
+            Case RAMP_TYPE_MAP 'Pressure
                 rampToEcuUnits = frmGlobal.pressureToEcuUnits(data, frmGlobal.engineData.mapType, frmGlobal.engineData.mapUnitsType, False)
-            Case 0 'RPM
+            Case RAMP_TYPE_RPM 'RPM
                 ' RPM is stored in ECU units without scaling.
                 rampToEcuUnits = CShort(data)
-            Case 4 'Speed
+            Case RAMP_TYPE_SPEED 'Speed
                 rampToEcuUnits = frmGlobal.speedToEcuUnits(data)
-            Case 1 'Time
+            Case RAMP_TYPE_TIME 'Time
                 rampToEcuUnits = frmGlobal.timeToEcuUnits(data)
-            Case 2 'TPS
+            Case RAMP_TYPE_TPS 'TPS
                 rampToEcuUnits = frmGlobal.percentToEcuUnits(data)
             Case Else
                 Return 0
@@ -1464,15 +1464,15 @@ Public Class frmStage
 
     Private Function ecuUnitsToRamp(ByVal data As Short) As Single
         Select Case frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).rampType
-            Case 3 'Pressure
+            Case RAMP_TYPE_MAP 'Pressure
                 ecuUnitsToRamp = frmGlobal.ecuUnitsToPressure(data, frmGlobal.engineData.mapType, frmGlobal.engineData.mapUnitsType, False)
-            Case 0 'RPM
+            Case RAMP_TYPE_RPM 'RPM
                 ecuUnitsToRamp = data
-            Case 4 'Speed
+            Case RAMP_TYPE_SPEED 'Speed
                 ecuUnitsToRamp = frmGlobal.ecuUnitsToSpeed(data)
-            Case 1 'Time
+            Case RAMP_TYPE_TIME 'Time
                 ecuUnitsToRamp = frmGlobal.ecuUnitsToTime(data)
-            Case 2 'TPS
+            Case RAMP_TYPE_TPS 'TPS
                 ecuUnitsToRamp = frmGlobal.ecuUnitsToPercent(data)
             Case Else
                 Return 0
@@ -1570,23 +1570,23 @@ Public Class frmStage
 
         'Note use EcuUnits
         Select Case frmGlobal.engineData.stage(k, j).rampType
-            Case 3 'Pressure
+            Case RAMP_TYPE_MAP 'Pressure
                 'Current pressure values
                 frmGlobal.engineData.stage(k, j).rampStart = frmGlobal.pressureToEcuUnits(10, frmGlobal.engineData.mapType, frmGlobal.engineData.mapUnitsType, False)
                 frmGlobal.engineData.stage(k, j).rampEnd = frmGlobal.pressureToEcuUnits(20, frmGlobal.engineData.mapType, frmGlobal.engineData.mapUnitsType, False)
-            Case 0 'RPM
+            Case RAMP_TYPE_RPM 'RPM
                 'Current rpm values
                 frmGlobal.engineData.stage(k, j).rampStart = 1000
                 frmGlobal.engineData.stage(k, j).rampEnd = 5000
-            Case 4 'Speed
+            Case RAMP_TYPE_SPEED 'Speed
                 'Current speed values
                 frmGlobal.engineData.stage(k, j).rampStart = frmGlobal.speedToEcuUnits(10)
                 frmGlobal.engineData.stage(k, j).rampEnd = frmGlobal.speedToEcuUnits(100)
-            Case 1 'Time
+            Case RAMP_TYPE_TIME 'Time
                 frmGlobal.engineData.stage(k, j).rampStart = frmGlobal.timeToEcuUnits(0)
                 frmGlobal.engineData.stage(k, j).rampEnd = frmGlobal.timeToEcuUnits(10)
                 frmGlobal.engineData.stage(k, j).rampTimeType = frmGlobal.RAMP_TIME_RESET
-            Case 2 'TPS
+            Case RAMP_TYPE_TPS 'TPS
                 'Current tps values
                 frmGlobal.engineData.stage(k, j).rampStart = frmGlobal.percentToEcuUnits(50)
                 frmGlobal.engineData.stage(k, j).rampEnd = frmGlobal.percentToEcuUnits(100)
