@@ -127,7 +127,7 @@ Public Class frmStage
                 Me.Text = "Output 4: Setup"
                 afrFlag = False
                 digitalOutputFrame.Visible = False
-            Case 4
+            Case AFR_STAGE_INDEX
                 windowNumber = frmStageAfrWindowNumber
                 Me.Text = "AFR Control (Closed Loop): Setup"
                 afrFlag = True
@@ -177,7 +177,7 @@ Public Class frmStage
                 frmGlobal.windowWithFocus = frmStageThreeWindowNumber
             Case 3
                 frmGlobal.windowWithFocus = frmStageFourWindowNumber
-            Case 4
+            Case AFR_STAGE_INDEX
                 frmGlobal.windowWithFocus = frmStageAfrWindowNumber
         End Select
     End Sub
@@ -461,7 +461,7 @@ Public Class frmStage
                 frmMain.myMsgBox("Output 1 and 2 must be disabled to use this output!", myMsgBoxType.Critical)
             End If
         Else
-            If frmGlobal.engineData.stage(4, frmGlobal.engineData.tuneIndex).enable > 0 Then
+            If frmGlobal.engineData.stage(AFR_STAGE_INDEX, frmGlobal.engineData.tuneIndex).enable > 0 Then
                 okToUseThisStageFlag = False
                 frmMain.myMsgBox("AFR Control must be disabled to use this output!", myMsgBoxType.Critical)
             End If
@@ -1255,7 +1255,7 @@ Public Class frmStage
         End If
 
         If flag Then
-            If myIndex = 0 Or myIndex = 1 Or myIndex = 4 Then
+            If myIndex = 0 Or myIndex = 1 Or myIndex = AFR_STAGE_INDEX Then
                 checkForOtherStages()
                 If okToUseThisStageFlag = False Then
                     frmGlobal.engineData.stage(myIndex, frmGlobal.engineData.tuneIndex).enable = 0
