@@ -17,13 +17,13 @@ Public Class frmHeaterControl
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
         Me.Text = "Heater Control"
-        ' Index into frmGlobal.saveWindow; the literal 9 in frmActivated must stay equal to it.
-        windowNumber = 9 'reference to the frmGlobal list of windows
+        ' Index into frmGlobal.saveWindow; frmActivated uses the same number.
+        windowNumber = frmHeaterControlWindowNumber 'reference to the frmGlobal list of windows
         Me.DoubleBuffered = 1
     End Sub
 
     Private Sub frmActivated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        frmGlobal.windowWithFocus = 9
+        frmGlobal.windowWithFocus = frmHeaterControlWindowNumber
     End Sub
 
     Private Sub frmDeactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
