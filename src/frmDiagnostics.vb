@@ -52,7 +52,6 @@ Public Class frmDiagnostics
         setupButton3()
 
         'center everything...position vertically
-        Dim x As Single = Me.ClientSize.Width / 2 - Button1.Width / 2
         ' updateWindow reads realTimeData, so it must run before keyDownFlag is cleared and keys
         ' are accepted.
         updateWindow()
