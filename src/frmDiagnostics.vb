@@ -111,13 +111,13 @@ Public Class frmDiagnostics
             ' Each Case matches a single bit. This relies on Fire storing exactly one bit, so some
             ' other value would leave the previous text in place.
             Select Case solenoidState
-                Case &H1
+                Case SOLENOID_BIT_0
                     Label3.Text = "Current " + realTimeData.outputCurrent0.ToString("F1")
-                Case &H2
+                Case SOLENOID_BIT_1
                     Label3.Text = "Current " + realTimeData.outputCurrent1.ToString("F1")
-                Case &H4
+                Case SOLENOID_BIT_2
                     Label3.Text = "Current " + realTimeData.outputCurrent2.ToString("F1")
-                Case &H8
+                Case SOLENOID_BIT_3
                     Label3.Text = "Current " + realTimeData.outputCurrent3.ToString("F1")
                 Case Else
 
