@@ -34,10 +34,6 @@ Public Class frmAdvancedDiagnostics
     Private Const DATA_ROW_OUT_4_CURRENT_ISR As Integer = 18
     Private Const DATA_ROW_OUT_4_CURRENT_LIMIT As Integer = 19
 
-    ' background and foreground colors
-    Private myBackColor As Color
-    Private myForeColor As Color
-
     ' constructor - set up the window
     Public Sub New()
 
@@ -204,10 +200,6 @@ Public Class frmAdvancedDiagnostics
         ' This runs once from setupForm while setupFlag is still True and then does nothing, so
         ' the first dashes come from setupForm itself.
         Dim rowLoop As Integer
-        Dim fc As Color
-
-        ' set foreground color
-        fc = Color.Black
 
         ' check setup flag
         If setupFlag = False Then
