@@ -46,7 +46,7 @@ Public Class frmAdvancedDiagnostics
         Me.Text = "Advanced Diagnostics"
         ' Index into saveWindow, and the value Activated puts in windowWithFocus; both must use
         ' the same number.
-        windowNumber = 14
+        windowNumber = frmAdvancedDiagnosticWindowNumber
 
         ' initialize form controls
         Me.MaximizeBox = False
@@ -279,7 +279,7 @@ Public Class frmAdvancedDiagnostics
     ' activated - got focus
     Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' Same number as windowNumber; Deactivate sets it back to 0.
-        windowWithFocus = 14
+        windowWithFocus = frmAdvancedDiagnosticWindowNumber
     End Sub
 
     ' deactivated - lost focus
