@@ -192,7 +192,6 @@ Public Class frmPlot
 
     Private Sub setupFrame()
         Dim i As Integer
-        Dim CColor As Color 'set to black
         For i = 0 To UBound(headerLabel)
             headerLabel(i) = New Label
             Me.Controls.Add(headerLabel(i))
@@ -322,7 +321,7 @@ Public Class frmPlot
     ''' </summary>
     Private Sub fixMaxMin(ByVal index As Integer, ByRef yMin As Single, ByRef yMax As Single)
         Dim ratio1, ratio2 As Single
-        Dim n, d As Single
+        Dim d As Single
         Dim j As Integer 'index
         ratio1 = 1
         ratio2 = 1 'prepare for the (numerator / denominator) multiplication later
@@ -523,10 +522,8 @@ Public Class frmPlot
     End Sub
 
     Sub loadData()
-        Dim myColor As Color 'set to black
         Dim j As Integer
         Dim indexMax As Integer
-        Dim myDecimalPlaces As Integer
         Dim maxSize As Integer
         ReDim myAxis.lines(CInt(UBound(myCheck)))
         indexMax = UBound(dataAcqData.time)
