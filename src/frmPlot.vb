@@ -166,7 +166,7 @@ Public Class frmPlot
                 count = 0
             End If
             height = c1Label(0).Height + vert
-            For i = 1 To CInt(UBound(c1Label))
+            For i = 1 To UBound(c1Label)
                 If myCheck(i).Visible = True Then
                     myCheck(i).Location = New Point(myCheck(0).Left, CInt(myCheck(0).Top + height * count))
                     unitLabel(i).Location = New Point(unitLabel(0).Left, CInt(myCheck(0).Top + height * count))
@@ -266,8 +266,8 @@ Public Class frmPlot
 
         For i = 0 To UBound(myCheck)
             ' dataAcqData.y must already hold at least 19 entries when the form is constructed.
-            myCheck(i).Text = CType(dataAcqData.y(i).text, String)
-            unitLabel(i).Text = CType(dataAcqData.y(i).unit, String)
+            myCheck(i).Text = dataAcqData.y(i).text
+            unitLabel(i).Text = dataAcqData.y(i).unit
         Next
 
         footerFrame = New MyFrameBox
@@ -487,14 +487,14 @@ Public Class frmPlot
         ' The main plot takes 90 percent of the free height and the overview the rest. Example:
         ' client height 600 and footer height 20 leave 540, so the main plot is 486 high and the
         ' overview 54, starting 10 px under it.
-        Dim windowHeight As Single = CInt(Me.ClientSize.Height - footerFrame.Height - 40)
+        Dim windowHeight As Single = Me.ClientSize.Height - footerFrame.Height - 40
         Dim height As Single = CType(windowHeight * 0.9, Single)
         Dim offset As Single = windowHeight - height
 
         myAxis.borderColor = Color.White
         myAxis.thickness = 0.1
         myAxis.left = 235
-        myAxis.top = CInt(footerFrame.Bottom + 15)
+        myAxis.top = footerFrame.Bottom + 15
         myAxis.width = Me.ClientSize.Width - myAxis.left - 20
         myAxis.height = height
         myAxis.fullPlot.top = myAxis.top + myAxis.height + 10
@@ -525,7 +525,7 @@ Public Class frmPlot
         Dim j As Integer
         Dim indexMax As Integer
         Dim maxSize As Integer
-        ReDim myAxis.lines(CInt(UBound(myCheck)))
+        ReDim myAxis.lines(UBound(myCheck))
         indexMax = UBound(dataAcqData.time)
         ReDim myAxis.time(indexMax)
         ReDim myAxis.timeScreenData(indexMax)
@@ -808,18 +808,18 @@ Public Class frmPlot
                 If myAxis.grid.enable = True Then
                     ' xNum intervals need xNum + 1 lines, so both loops run from 0 to the count
                     ' inclusive. In this first loop yStep holds the bottom edge, not a step.
-                    xStep = CSng(myAxis.width / myAxis.grid.xNum)
-                    xPos = CSng(myAxis.left)
-                    yPos = CSng(myAxis.top)
-                    yStep = CSng(myAxis.top + myAxis.height)
+                    xStep = myAxis.width / myAxis.grid.xNum
+                    xPos = myAxis.left
+                    yPos = myAxis.top
+                    yStep = myAxis.top + myAxis.height
                     For i = 0 To myAxis.grid.xNum
                         e.DrawLine(gridPen, xPos, yPos, xPos, yStep)
                         xPos = xPos + xStep
                     Next
-                    yPos = CSng(myAxis.top)
-                    yStep = CSng(myAxis.height / myAxis.grid.yNum)
-                    xPos = CSng(myAxis.left)
-                    xStep = CSng(myAxis.left + myAxis.width)
+                    yPos = myAxis.top
+                    yStep = myAxis.height / myAxis.grid.yNum
+                    xPos = myAxis.left
+                    xStep = myAxis.left + myAxis.width
                     For i = 0 To myAxis.grid.yNum
                         e.DrawLine(gridPen, xPos, yPos, xStep, yPos)
                         yPos = yPos + yStep
@@ -845,7 +845,7 @@ Public Class frmPlot
                                 myPen.DashStyle = Drawing2D.DashStyle.Dot
                                 If myAxis.lines(index).numLimits > 0 Then
                                     For i = 0 To myAxis.lines(index).numLimits - 1
-                                        e.DrawLine(myPen, myAxis.timeScreenData(CInt(myAxis.indexMin)), myAxis.lines(index).limitsScreen(i), myAxis.timeScreenData(CInt(myAxis.indexMax)), myAxis.lines(index).limitsScreen(i))
+                                        e.DrawLine(myPen, myAxis.timeScreenData(myAxis.indexMin), myAxis.lines(index).limitsScreen(i), myAxis.timeScreenData(myAxis.indexMax), myAxis.lines(index).limitsScreen(i))
                                     Next
                                 End If
                             End If
