@@ -1134,7 +1134,6 @@ Public Class frmPlot
         Dim SWriteFile As StreamWriter
         Dim s, fileName As String
         Dim i As Integer
-        Dim stw As StreamWriter
         Dim j As Integer
 
         'set filds if the file is a csv file. Otherwise record as a text file.
@@ -1152,8 +1151,7 @@ Public Class frmPlot
             SWriteFile = New StreamWriter(fileName)
             'write header
             With SWriteFile
-                stw = SWriteFile
-                Using (stw)
+                Using (SWriteFile)
                     s = "Time (sec)"
                     For j = 0 To UBound(dataAcqData.y)
                         ' Header and rows use the same condition, so columns stay aligned.
