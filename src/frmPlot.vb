@@ -18,10 +18,10 @@ Public Class frmPlot
     Dim footerLabel(2) As Label
     Dim infoLabel As Label
     Dim timeLable(3) As Label
-    Dim myCheck(18) As CheckBox
-    Dim unitLabel(18) As Label
-    Dim c1Label(18) As Label
-    Dim c2Label(18) As Label
+    Dim myCheck(LINE_INDEX_NAME_LAST) As CheckBox
+    Dim unitLabel(LINE_INDEX_NAME_LAST) As Label
+    Dim c1Label(LINE_INDEX_NAME_LAST) As Label
+    Dim c2Label(LINE_INDEX_NAME_LAST) As Label
     Dim windowNumber As Integer
     Dim setupFlag As Boolean = True
     Dim myAxis As axisType
@@ -616,7 +616,7 @@ Public Class frmPlot
             End If
         Next
         ReDim myAxis.fullPlot.timeScreen(indexMax)
-        ReDim myAxis.fullPlot.yScreen(indexMax, 18)
+        ReDim myAxis.fullPlot.yScreen(indexMax, LINE_INDEX_NAME_LAST)
 
     End Sub
 
