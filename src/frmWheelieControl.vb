@@ -92,7 +92,7 @@ Public Class frmWheelieControl
         ' Add any initialization after the InitializeComponent() call.
 
         errorLabel.Text = ""
-        windowNumber = 13
+        windowNumber = frmWheelieControlWindowNumber
         Me.Text = "Wheelie Control"
 
         Me.MaximizeBox = False
@@ -133,7 +133,7 @@ Public Class frmWheelieControl
 
     Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' Matches windowNumber. 0 means this window no longer has focus.
-        windowWithFocus = 13
+        windowWithFocus = frmWheelieControlWindowNumber
     End Sub
 
     Private Sub frmStage_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
@@ -449,7 +449,7 @@ Public Class frmWheelieControl
     Private Sub setupChannelCheck()
 
         ' For controller type 2 the AFR box replaces Output #1 and Output #2.
-        If engineData.controllerType = 2 Then
+        If engineData.controllerType = CONTROLLER_TYPE_CLOSED_LOOP Then
             channelCheck(0).Visible = False
             channelCheck(1).Visible = False
             channelCheck(2).Visible = True
