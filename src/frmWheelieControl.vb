@@ -76,7 +76,6 @@ Public Class frmWheelieControl
     Private undoFlag(10) As Boolean
     Private newDataFlag As Boolean             'set true anytime new data has been sent over to the
 
-    Private okToUseThisStageFlag As Boolean           'set true if the current stage is configured for use
     Private xCursorOld(1) As Single
     Private yCursorOld(1) As Single
     Private myFrame As MyFrameBox
@@ -394,11 +393,6 @@ Public Class frmWheelieControl
 
     Private Sub moveForm()
 
-        Const offset As Single = 20
-        Const Ybuffer As Single = 30
-        Dim Ytop As Single
-
-        Ytop = 30
         If setupFlag Then Exit Sub
 
         stageEnable.Location = New System.Drawing.Point(20, 10)
