@@ -68,8 +68,6 @@ Public Class frmWaterMethControl
     '
     Dim newDataFlag As Boolean
     '
-    Dim okToUseThisStageFlag As Boolean
-    '
     Dim xCursorOld(1), yCursorOld(1) As Single
 
     Public Sub New()
@@ -257,7 +255,6 @@ Public Class frmWaterMethControl
                 rampUnits = "psi"
                 rampFormat = "F2"
             Case Else
-                Dim foo As String = "unknown"
         End Select
         rampName = "Pressure "
         ' These limits, in display units, apply to both pressure text boxes.
@@ -275,11 +272,6 @@ Public Class frmWaterMethControl
 
     Private Sub moveForm()
 
-        Dim gap, buttonYoffset As Single
-        '
-        gap = 20
-        buttonYoffset = 30
-        '
         If setupFlag Then Exit Sub
         stageEnable.Location = New Point(20, 10)
         errorLabel.Location = New Point(stageEnable.Right + 10, 10)
