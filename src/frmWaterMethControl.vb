@@ -248,10 +248,10 @@ Public Class frmWaterMethControl
         ' 1 selects kPa with one decimal and 0 psi with two. Any other value leaves rampUnits and
         ' rampFormat as they were.
         Select Case engineData.mapUnitsType
-            Case 1
+            Case PRESSURE_UNITS_KPA
                 rampUnits = "kPa"
                 rampFormat = "F1"
-            Case 0
+            Case PRESSURE_UNITS_PSI
                 rampUnits = "psi"
                 rampFormat = "F2"
             Case Else
