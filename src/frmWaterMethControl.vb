@@ -525,11 +525,9 @@ Public Class frmWaterMethControl
             myPoint3 = New Point(graphData.xCursor(1) + 4, graphData.yCursor(1) - 8)
             Dim myPointArray() As Point = {myPoint1, myPoint2, myPoint3}
 
-            Dim myPoints() As Point = myPointArray
-
             ' The cursor line and its flag are drawn only while the stage is enabled.
             If frmGlobal.engineData.waterMethControl.enable > 0 Then
-                e.FillPolygon(myBrush, myPoints)
+                e.FillPolygon(myBrush, myPointArray)
                 e.DrawLine(plotCursorPen, graphData.xCursor(0), graphData.yCursor(0), graphData.xCursor(1), graphData.yCursor(1))
 
             End If
