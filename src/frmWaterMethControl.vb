@@ -707,7 +707,7 @@ Public Class frmWaterMethControl
 
         Dim n As Integer = UBound(frmGlobal.engineData.waterMethControl.rampArray)
         '
-        Dim foo As Single = CShort(frmGlobal.engineData.waterMethControl.rampEnd - frmGlobal.engineData.waterMethControl.rampStart) / n
+        Dim foo As Single = (frmGlobal.engineData.waterMethControl.rampEnd - frmGlobal.engineData.waterMethControl.rampStart) / n
         Dim deltaRamp As Int16 = CShort(foo)
         If deltaRamp < 1 Then deltaRamp = 1
         Dim i As Integer
@@ -731,7 +731,7 @@ Public Class frmWaterMethControl
         For i = 0 To n
             ' Straight line from percentStart to percentEnd. For 0 and 100 with n 10, point i is
             ' 10 * i.
-            Dim foo As Single = CShort(engineData.waterMethControl.percentEnd - engineData.waterMethControl.percentStart) / n * i
+            Dim foo As Single = (engineData.waterMethControl.percentEnd - engineData.waterMethControl.percentStart) / n * i
             engineData.waterMethControl.percentArray(i) = engineData.waterMethControl.percentStart + foo
         Next
         '
