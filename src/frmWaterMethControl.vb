@@ -746,38 +746,38 @@ Public Class frmWaterMethControl
         If Not (setupFlag) Then
             Dim dataFlag As Boolean = False
             '
-            Dim newdatadata As Int16
+            Dim ecuValue As Int16
             Select Case code
                 Case 0
-                    newdatadata = percentToEcuUnits(newData)
+                    ecuValue = percentToEcuUnits(newData)
                     ' Compared in ECU units, so retyping the same value sends nothing. The start
                     ' is also written into the first curve point.
-                    If frmGlobal.engineData.waterMethControl.percentStart <> newdatadata Then
-                        frmGlobal.engineData.waterMethControl.percentStart = newdatadata
-                        frmGlobal.engineData.waterMethControl.percentArray(0) = newdatadata
+                    If frmGlobal.engineData.waterMethControl.percentStart <> ecuValue Then
+                        frmGlobal.engineData.waterMethControl.percentStart = ecuValue
+                        frmGlobal.engineData.waterMethControl.percentArray(0) = ecuValue
                         dataFlag = True
                     End If
                 Case 1
-                    newdatadata = percentToEcuUnits(newData)
-                    If frmGlobal.engineData.waterMethControl.percentEnd <> newdatadata Then
-                        frmGlobal.engineData.waterMethControl.percentEnd = newdatadata
+                    ecuValue = percentToEcuUnits(newData)
+                    If frmGlobal.engineData.waterMethControl.percentEnd <> ecuValue Then
+                        frmGlobal.engineData.waterMethControl.percentEnd = ecuValue
                         ' The final value is also written into the last curve point.
-                        frmGlobal.engineData.waterMethControl.percentArray(UBound(frmGlobal.engineData.waterMethControl.percentArray)) = newdatadata
+                        frmGlobal.engineData.waterMethControl.percentArray(UBound(frmGlobal.engineData.waterMethControl.percentArray)) = ecuValue
                         dataFlag = True
                     End If
                 Case 2
-                    newdatadata = rampToEcuUnits(newData)
-                    If frmGlobal.engineData.waterMethControl.rampStart <> newdatadata Then
-                        frmGlobal.engineData.waterMethControl.rampStart = newdatadata
+                    ecuValue = rampToEcuUnits(newData)
+                    If frmGlobal.engineData.waterMethControl.rampStart <> ecuValue Then
+                        frmGlobal.engineData.waterMethControl.rampStart = ecuValue
                         ' A new pressure start or end recomputes every ramp point, and rampEnd may
                         ' be moved to the last step.
                         computeRamp()
                         dataFlag = True
                     End If
                 Case 3
-                    newdatadata = rampToEcuUnits(newData)
-                    If frmGlobal.engineData.waterMethControl.rampEnd <> newdatadata Then
-                        frmGlobal.engineData.waterMethControl.rampEnd = newdatadata
+                    ecuValue = rampToEcuUnits(newData)
+                    If frmGlobal.engineData.waterMethControl.rampEnd <> ecuValue Then
+                        frmGlobal.engineData.waterMethControl.rampEnd = ecuValue
                         computeRamp()
                         dataFlag = True
                     End If
