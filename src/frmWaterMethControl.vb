@@ -707,13 +707,13 @@ Public Class frmWaterMethControl
 
         Dim n As Integer = UBound(frmGlobal.engineData.waterMethControl.rampArray)
         '
-        Dim foo As Single = (frmGlobal.engineData.waterMethControl.rampEnd - frmGlobal.engineData.waterMethControl.rampStart) / n
-        Dim deltaRamp As Int16 = CShort(foo)
+        Dim offset As Single = (frmGlobal.engineData.waterMethControl.rampEnd - frmGlobal.engineData.waterMethControl.rampStart) / n
+        Dim deltaRamp As Int16 = CShort(offset)
         If deltaRamp < 1 Then deltaRamp = 1
         Dim i As Integer
         For i = 0 To n
-            foo = deltaRamp * i
-            frmGlobal.engineData.waterMethControl.rampArray(i) = CShort(engineData.waterMethControl.rampStart + foo)
+            offset = deltaRamp * i
+            frmGlobal.engineData.waterMethControl.rampArray(i) = CShort(engineData.waterMethControl.rampStart + offset)
         Next
         ' rampEnd is moved to the last computed point, so in that example the typed end of 205
         ' becomes 200. An end at or below the start gives a ramp rising 1 unit per point.
@@ -731,8 +731,8 @@ Public Class frmWaterMethControl
         For i = 0 To n
             ' Straight line from percentStart to percentEnd. For 0 and 100 with n 10, point i is
             ' 10 * i.
-            Dim foo As Single = (engineData.waterMethControl.percentEnd - engineData.waterMethControl.percentStart) / n * i
-            engineData.waterMethControl.percentArray(i) = engineData.waterMethControl.percentStart + foo
+            Dim offset As Single = (engineData.waterMethControl.percentEnd - engineData.waterMethControl.percentStart) / n * i
+            engineData.waterMethControl.percentArray(i) = engineData.waterMethControl.percentStart + offset
         Next
         '
         loadData()
