@@ -141,7 +141,6 @@ Public Class frmPlot
         Dim vert As Single
         Dim count, i As Integer
         Dim height As Single
-        Dim yOffset As Single
         If setupFlag = False Then 'form already setup so move labels.
             vert = 2
             headerLabel(0).Location = New Point(10, 0)
@@ -345,7 +344,7 @@ Public Class frmPlot
     Private Sub scaleData(ByVal index As Integer)
         Dim left, top, height As Single
         Dim i As Integer
-        Dim yMulti, yMin, yMax, tMin, tMax As Single
+        Dim yMin, yMax, tMin, tMax As Single
         Dim width As Single
         Dim j As Integer
         'scale data from full plot width
