@@ -15,8 +15,7 @@ Public Class frmAdvancedDiagnostics
     Private Const DATA_ROW_OUT_1 As Integer = 1
     ''' <summary>
     ''' Each output block is a title row followed by the current, interrupt and limit rows; rows 0,
-    ''' 5, 10, 15 and 20 hold no output data. updateForm writes these same row numbers as literals,
-    ''' so a change here must be repeated there.
+    ''' 5, 10, 15 and 20 hold no output data.
     ''' </summary>
     Private Const DATA_ROW_OUT_1_CURRENT As Integer = 2
     Private Const DATA_ROW_OUT_1_CURRENT_ISR As Integer = 3
@@ -211,40 +210,40 @@ Public Class frmAdvancedDiagnostics
                 If ecuOnline = True Then
 
                     ' show current status
-                    .Item(1, 1).Value = " "
-                    .Item(1, 2).Value = realTimeData.current(0)
-                    .Item(2, 2).Value = realTimeData.currentBits(0)
-                    .Item(1, 3).Value = realTimeData.currentIsr(0)
-                    .Item(2, 3).Value = realTimeData.currentIsrBits(0)
+                    .Item(1, DATA_ROW_OUT_1).Value = " "
+                    .Item(1, DATA_ROW_OUT_1_CURRENT).Value = realTimeData.current(0)
+                    .Item(2, DATA_ROW_OUT_1_CURRENT).Value = realTimeData.currentBits(0)
+                    .Item(1, DATA_ROW_OUT_1_CURRENT_ISR).Value = realTimeData.currentIsr(0)
+                    .Item(2, DATA_ROW_OUT_1_CURRENT_ISR).Value = realTimeData.currentIsrBits(0)
                     ' The interrupt sample count goes in column 3 of the interrupt row.
-                    .Item(3, 3).Value = realTimeData.isrCount(0)
-                    .Item(1, 4).Value = realTimeData.currentMax(0)
+                    .Item(3, DATA_ROW_OUT_1_CURRENT_ISR).Value = realTimeData.isrCount(0)
+                    .Item(1, DATA_ROW_OUT_1_CURRENT_LIMIT).Value = realTimeData.currentMax(0)
 
                     ' A blank replaces the dashes on each output title row once the unit is
                     ' online.
-                    .Item(1, 6).Value = " "
-                    .Item(1, 7).Value = realTimeData.current(1)
-                    .Item(2, 7).Value = realTimeData.currentBits(1)
-                    .Item(1, 8).Value = realTimeData.currentIsr(1)
-                    .Item(2, 8).Value = realTimeData.currentIsrBits(1)
-                    .Item(3, 8).Value = realTimeData.isrCount(1)
-                    .Item(1, 9).Value = realTimeData.currentMax(1)
+                    .Item(1, DATA_ROW_OUT_2).Value = " "
+                    .Item(1, DATA_ROW_OUT_2_CURRENT).Value = realTimeData.current(1)
+                    .Item(2, DATA_ROW_OUT_2_CURRENT).Value = realTimeData.currentBits(1)
+                    .Item(1, DATA_ROW_OUT_2_CURRENT_ISR).Value = realTimeData.currentIsr(1)
+                    .Item(2, DATA_ROW_OUT_2_CURRENT_ISR).Value = realTimeData.currentIsrBits(1)
+                    .Item(3, DATA_ROW_OUT_2_CURRENT_ISR).Value = realTimeData.isrCount(1)
+                    .Item(1, DATA_ROW_OUT_2_CURRENT_LIMIT).Value = realTimeData.currentMax(1)
 
-                    .Item(1, 11).Value = " "
-                    .Item(1, 12).Value = realTimeData.current(2)
-                    .Item(2, 12).Value = realTimeData.currentBits(2)
-                    .Item(1, 13).Value = realTimeData.currentIsr(2)
-                    .Item(2, 13).Value = realTimeData.currentIsrBits(2)
-                    .Item(3, 13).Value = realTimeData.isrCount(2)
-                    .Item(1, 14).Value = realTimeData.currentMax(2)
+                    .Item(1, DATA_ROW_OUT_3).Value = " "
+                    .Item(1, DATA_ROW_OUT_3_CURRENT).Value = realTimeData.current(2)
+                    .Item(2, DATA_ROW_OUT_3_CURRENT).Value = realTimeData.currentBits(2)
+                    .Item(1, DATA_ROW_OUT_3_CURRENT_ISR).Value = realTimeData.currentIsr(2)
+                    .Item(2, DATA_ROW_OUT_3_CURRENT_ISR).Value = realTimeData.currentIsrBits(2)
+                    .Item(3, DATA_ROW_OUT_3_CURRENT_ISR).Value = realTimeData.isrCount(2)
+                    .Item(1, DATA_ROW_OUT_3_CURRENT_LIMIT).Value = realTimeData.currentMax(2)
 
-                    .Item(1, 16).Value = " "
-                    .Item(1, 17).Value = realTimeData.current(3)
-                    .Item(2, 17).Value = realTimeData.currentBits(3)
-                    .Item(1, 18).Value = realTimeData.currentIsr(3)
-                    .Item(2, 18).Value = realTimeData.currentIsrBits(3)
-                    .Item(3, 18).Value = realTimeData.isrCount(3)
-                    .Item(1, 19).Value = realTimeData.currentMax(3)
+                    .Item(1, DATA_ROW_OUT_4).Value = " "
+                    .Item(1, DATA_ROW_OUT_4_CURRENT).Value = realTimeData.current(3)
+                    .Item(2, DATA_ROW_OUT_4_CURRENT).Value = realTimeData.currentBits(3)
+                    .Item(1, DATA_ROW_OUT_4_CURRENT_ISR).Value = realTimeData.currentIsr(3)
+                    .Item(2, DATA_ROW_OUT_4_CURRENT_ISR).Value = realTimeData.currentIsrBits(3)
+                    .Item(3, DATA_ROW_OUT_4_CURRENT_ISR).Value = realTimeData.isrCount(3)
+                    .Item(1, DATA_ROW_OUT_4_CURRENT_LIMIT).Value = realTimeData.currentMax(3)
 
                 Else
 
