@@ -2008,13 +2008,13 @@ Public Class frmMain
     ''' here, after FormClosing has hidden the child windows.
     ''' </summary>
     Private Sub frmMain_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
-        frmGlobal.saveWindow(0).open = True
-        frmGlobal.saveWindow(0).windowState = CByte(Me.WindowState)
+        frmGlobal.saveWindow(frmGlobal.frmMainWindowNumber).open = True
+        frmGlobal.saveWindow(frmGlobal.frmMainWindowNumber).windowState = CByte(Me.WindowState)
         If Me.WindowState = FormWindowState.Normal Then
-            frmGlobal.saveWindow(0).top = Me.Top
-            frmGlobal.saveWindow(0).left = Me.Left
-            frmGlobal.saveWindow(0).width = Me.Width
-            frmGlobal.saveWindow(0).height = Me.Height
+            frmGlobal.saveWindow(frmGlobal.frmMainWindowNumber).top = Me.Top
+            frmGlobal.saveWindow(frmGlobal.frmMainWindowNumber).left = Me.Left
+            frmGlobal.saveWindow(frmGlobal.frmMainWindowNumber).width = Me.Width
+            frmGlobal.saveWindow(frmGlobal.frmMainWindowNumber).height = Me.Height
         End If
         WriteConfigFile()
     End Sub
@@ -2046,15 +2046,15 @@ Public Class frmMain
         ReadConfigFile()
 
         'Check if this is the firts time
-        If frmGlobal.saveWindow(0).width = 0 Or frmGlobal.saveWindow(0).height = 0 Then
+        If frmGlobal.saveWindow(frmGlobal.frmMainWindowNumber).width = 0 Or frmGlobal.saveWindow(frmGlobal.frmMainWindowNumber).height = 0 Then
             frmGlobal.resetWindowPositions()
         End If
 
-        Me.Top = frmGlobal.saveWindow(0).top
-        Me.Left = frmGlobal.saveWindow(0).left
-        Me.Width = frmGlobal.saveWindow(0).width
-        Me.Height = frmGlobal.saveWindow(0).height
-        Me.WindowState = CType(frmGlobal.saveWindow(0).windowState, FormWindowState)
+        Me.Top = frmGlobal.saveWindow(frmGlobal.frmMainWindowNumber).top
+        Me.Left = frmGlobal.saveWindow(frmGlobal.frmMainWindowNumber).left
+        Me.Width = frmGlobal.saveWindow(frmGlobal.frmMainWindowNumber).width
+        Me.Height = frmGlobal.saveWindow(frmGlobal.frmMainWindowNumber).height
+        Me.WindowState = CType(frmGlobal.saveWindow(frmGlobal.frmMainWindowNumber).windowState, FormWindowState)
 
         ' Replaces the start-up directory read from the config file with the program's folder.
         frmGlobal.startUpDirectory = My.Application.Info.DirectoryPath
