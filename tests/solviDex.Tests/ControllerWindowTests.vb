@@ -112,14 +112,7 @@ Public Class ControllerWindowTests
         Dim window As frmWaterMethControl = solviDex.My.MyProject.Forms.frmWaterMethControl
         ' Its checkbox turns the control on and its boxes with it.
         window.stageEnable.Checked = True
-        Dim boxes = window.rampFrame.Controls.OfType(Of MyTextBox)().ToList()
-        Dim finalPercent = boxes.Single(Function(b) CInt(b.Tag) = 1)
-
-        finalPercent.Focus()
-        Application.DoEvents()
-        finalPercent.Text = "80"
-        boxes.Single(Function(b) CInt(b.Tag) = 0).Focus()
-        Application.DoEvents()
+        typeIntoRampBox(window.rampFrame, 1, "80", 0)
 
         Dim sent() As Byte = File.ReadAllBytes(Path.Combine(memory, "watermeth.bin"))
         ' The program's settings put back as they were.
@@ -144,14 +137,7 @@ Public Class ControllerWindowTests
         clickMenu(2, "Wheelie Control")
         Dim window As frmWheelieControl = solviDex.My.MyProject.Forms.frmWheelieControl
         window.stageEnable.Checked = True
-        Dim boxes = window.rampFrame.Controls.OfType(Of MyTextBox)().ToList()
-        Dim startPercent = boxes.Single(Function(b) CInt(b.Tag) = 0)
-
-        startPercent.Focus()
-        Application.DoEvents()
-        startPercent.Text = "25"
-        boxes.Single(Function(b) CInt(b.Tag) = 1).Focus()
-        Application.DoEvents()
+        typeIntoRampBox(window.rampFrame, 0, "25", 1)
 
         Dim sent() As Byte = File.ReadAllBytes(Path.Combine(memory, "wheelie.bin"))
         ' The program's settings put back as they were.

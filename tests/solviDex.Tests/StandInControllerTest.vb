@@ -64,6 +64,17 @@ Public MustInherit Class StandInControllerTest
         Loop
     End Sub
 
+    ''' <summary>Types text into the ramp box with the given Tag, then moves the focus to the box with leaveTag, as a user does.</summary>
+    Protected Sub typeIntoRampBox(ByVal rampFrame As Control, ByVal tag As Integer, ByVal text As String, ByVal leaveTag As Integer)
+        Dim boxes = rampFrame.Controls.OfType(Of MyTextBox)().ToList()
+        Dim box = boxes.Single(Function(b) CInt(b.Tag) = tag)
+        box.Focus()
+        Application.DoEvents()
+        box.Text = text
+        boxes.Single(Function(b) CInt(b.Tag) = leaveTag).Focus()
+        Application.DoEvents()
+    End Sub
+
     ''' <summary>A menu item of the main window, menu and item counted from 0 in the order setupForm adds them.</summary>
     Protected Function menuItem(ByVal main As frmMain, ByVal menu As Integer, ByVal item As Integer) As ToolStripItem
         Dim menus As MenuStrip = main.Controls.OfType(Of MenuStrip)().Single()

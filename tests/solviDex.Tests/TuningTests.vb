@@ -13,14 +13,7 @@ Public Class TuningTests
         frmGlobal.engineData.stage(4, tune).enable = 0
         Dim output1 As New frmStage(0)
         output1.setupWindow()
-        Dim boxes = output1.rampFrame.Controls.OfType(Of MyTextBox)().ToList()
-        Dim finalPercent = boxes.Single(Function(b) CInt(b.Tag) = 1)
-
-        finalPercent.Focus()
-        Application.DoEvents()
-        finalPercent.Text = "80"
-        boxes.Single(Function(b) CInt(b.Tag) = 0).Focus()
-        Application.DoEvents()
+        typeIntoRampBox(output1.rampFrame, 1, "80", 0)
 
         Assert.Equal(800S, frmGlobal.engineData.stage(0, tune).percentEnd)
         Assert.Equal(800S, frmGlobal.engineData.stage(0, tune).percentArray(10))
@@ -41,13 +34,7 @@ Public Class TuningTests
         frmGlobal.engineData.stage(0, tune).enable = 1
         Dim output1 As New frmStage(0)
         output1.setupWindow()
-        Dim boxes = output1.rampFrame.Controls.OfType(Of MyTextBox)().ToList()
-        Dim finalPercent = boxes.Single(Function(b) CInt(b.Tag) = 1)
-        finalPercent.Focus()
-        Application.DoEvents()
-        finalPercent.Text = "80"
-        boxes.Single(Function(b) CInt(b.Tag) = 0).Focus()
-        Application.DoEvents()
+        typeIntoRampBox(output1.rampFrame, 1, "80", 0)
         Dim edited() As Short = frmGlobal.engineData.stage(0, tune).percentArray.ToArray()
 
         output1.ResetButton.PerformClick()
