@@ -656,7 +656,6 @@ Public Class frmData
 
 #Region "Save/Restore Window"
     Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Activated
-        ' 7 matches windowNumber.
         frmGlobal.windowWithFocus = frmGlobal.frmDataWindowNumber
     End Sub
 

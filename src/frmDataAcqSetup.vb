@@ -116,7 +116,6 @@ Public Class frmDataAcqSetup
     End Sub
 
     Private Sub frmActivated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        ' 11 is the same number the constructor sets as windowNumber.
         frmGlobal.windowWithFocus = frmDataAcqSetupWindowNumber 'WINDOW_NUMBER_DATA_ACQ_SETUP
     End Sub
     Private Sub frmDeactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
